@@ -10,6 +10,7 @@ namespace PdaData
 	/// Web service exposing the author list as a DataSet; each request builds its own adapter and
 	/// data set, so no state is shared between calls.
 	/// </summary>
+	[WebService(Namespace="http://www.pdaservice.example/PdaWS")]
 	public class PdaWS : System.Web.Services.WebService
 	{
 		public PdaWS()

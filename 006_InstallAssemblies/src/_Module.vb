@@ -10,9 +10,9 @@ Module _Module
         Dim assemblyName As String = ""
         Dim command As String
 
-        ' Fewer than four arguments leave the command unset, so neither install nor uninstall
+        ' Fewer than three arguments leave the command unset, so neither install nor uninstall
         ' runs.
-        If params.Length > 3 Then
+        If params.Length > 2 Then
             ' if assembly have direcotry in install folder, it can be given as parameter "[path]assemblyname"
             For i As Integer = 1 To params.Length - 3
                 ' An unquoted path with spaces arrives split, so the middle arguments are

@@ -58,8 +58,8 @@ Partial Public Class ProductForm
             Dim sqlCeDb As SqlCeEngine = New SqlCeEngine(CONNECTIONSTRING)
             ' CreateDatabase fails if the file already exists, so the old replica is deleted
             ' first. Any local edits not yet synchronized are lost with it.
-            If File.Exists(LOCALDATABASE) Then
-                File.Delete(LOCALDATABASE)
+            If File.Exists(DevicePath(LOCALDATABASE)) Then
+                File.Delete(DevicePath(LOCALDATABASE))
             End If
             sqlCeDb.CreateDatabase()
             ' Synchronizing into the new, empty database creates the subscription and pulls the

@@ -5,7 +5,7 @@ Public Class DataAccess
     Public Sub New()
         ' Files are looked up next to the running assembly, and the trailing "\" lets file names
         ' be appended directly.
-        m_strAppPAth = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) & "\"
+        m_strAppPAth = System.IO.Path.GetDirectoryName(New System.Uri(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase).LocalPath) & "\"
     End Sub
 
     ''' <summary>
@@ -38,7 +38,7 @@ Public Class DataAccess
         strFile = m_strAppPAth & "CustomerDetails.xml"
         ds = New DataSet
         ' The ID is matched as a quoted string literal in the DataTable filter expression.
-        strFilter = "CustomerID = '" & strCustID & "'"
+        strFilter = "CustomerID = '" & Replace(strCustID, "'", "''") & "'"
         Try
             ds.ReadXml(strFile)
             adrCust = ds.Tables(0).Select(strFilter)
@@ -59,14 +59,14 @@ Public Class DataAccess
 
         strFile = m_strAppPAth & "Orders.xml"
         ds = New DataSet
-        strFilter = "CustomerID = '" & strCustID & "'"
+        strFilter = "CustomerID = '" & Replace(strCustID, "'", "''") & "'"
         Try
             ds.ReadXml(strFile)
             dvView = New DataView
             dvView.Table = ds.Tables(0)
             dvView.RowFilter = strFilter
-            ' Orders are listed newest first by OrderDate, which InsertOrder writes in the current
-            ' culture's short date form.
+            ' Orders are listed newest first by OrderDate, which InsertOrder writes as yyyy-MM-dd so
+            ' that the text sorts by date.
             dvView.Sort = "OrderDate DESC"
             dv = dvView
         Catch ex As Exception
@@ -104,7 +104,7 @@ Public Class DataAccess
 
         strFile = m_strAppPAth & "Products.xml"
         ds = New DataSet
-        strFilter = "CategoryID = '" & CategoryID & "'"
+        strFilter = "CategoryID = '" & Replace(CategoryID, "'", "''") & "'"
         Try
             ds.ReadXml(strFile)
             dvView = New DataView
@@ -168,7 +168,7 @@ Public Class DataAccess
             adoFieldNode.InnerText = Quantity
             adoOrderRecNode.AppendChild(adoFieldNode)
             adoFieldNode = adoDoc.CreateElement("OrderDate")
-            adoFieldNode.InnerText = Date.Now.ToShortDateString
+            adoFieldNode.InnerText = Date.Now.ToString("yyyy-MM-dd")
             adoOrderRecNode.AppendChild(adoFieldNode)
             adoFieldNode = adoDoc.CreateElement("CustomerID")
             adoFieldNode.InnerText = CustomerID

@@ -223,7 +223,7 @@ namespace Integrate
 
 		private static void Oops(IWin32Window w, Exception e)
 		{
-			MessageBox.Show(w, e.Message + "\r\n\r\n" + e.StackTrace, e.GetType().Name, MessageBoxButtons.OK, MessageBoxIcon.Warning);
+			MessageBox.Show((w == null) ? null : Control.FromHandle(w.Handle), e.Message + "\r\n\r\n" + e.StackTrace, e.GetType().Name, MessageBoxButtons.OK, MessageBoxIcon.Warning);
 		}
 
 		[STAThread]

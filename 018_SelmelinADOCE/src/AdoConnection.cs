@@ -39,7 +39,7 @@ namespace Selmelin.ADOCE
 
 		public AdoRecordset Execute(string commandText)
 		{
-			return new AdoRecordset(Invoke("Execute", InvokeFlags.Method | InvokeFlags.PropertyGet, commandText));
+			return new AdoRecordset((ComObject) Invoke("Execute", InvokeFlags.Method | InvokeFlags.PropertyGet, commandText));
 		}
 
 		/// <summary>
@@ -51,7 +51,7 @@ namespace Selmelin.ADOCE
 			// The slot starts at zero so that Value is an int even if the component never writes
 			// to it.
 			Selmelin.CFCOM.OutParameter p = new Selmelin.CFCOM.OutParameter(0);
-			AdoRecordset rec = new AdoRecordset(Invoke("Execute", InvokeFlags.Method | InvokeFlags.PropertyGet, commandText, p));
+			AdoRecordset rec = new AdoRecordset((ComObject) Invoke("Execute", InvokeFlags.Method | InvokeFlags.PropertyGet, commandText, p));
 			// Read only after Invoke has returned, because the component fills the slot during the
 			// call.
 			recordsAffected = (int) p.Value;
@@ -133,7 +133,7 @@ namespace Selmelin.ADOCE
 			{
 				// Each read wraps a fresh collection object, so callers should keep the result
 				// rather than re-read it in a loop.
-				return new AdoErrors(Invoke("Errors", InvokeFlags.Method | InvokeFlags.PropertyGet));
+				return new AdoErrors((ComObject) Invoke("Errors", InvokeFlags.Method | InvokeFlags.PropertyGet));
 			}
 		}
 
@@ -168,7 +168,7 @@ namespace Selmelin.ADOCE
 			get
 			{
 				// Like Errors, every read builds a new wrapper around the returned object.
-				return new AdoProperties(Invoke("Properties", InvokeFlags.Method | InvokeFlags.PropertyGet));
+				return new AdoProperties((ComObject) Invoke("Properties", InvokeFlags.Method | InvokeFlags.PropertyGet));
 			}
 		}
 

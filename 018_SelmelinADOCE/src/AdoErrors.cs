@@ -40,7 +40,7 @@ namespace Selmelin.ADOCE
 			get
 			{
 				// Every index read creates a new AdoError, which owns its own handle.
-				return new AdoError(Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
+				return new AdoError((ComObject) Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
 			}
 		}
 

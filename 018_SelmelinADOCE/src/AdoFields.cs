@@ -33,7 +33,7 @@ namespace Selmelin.ADOCE
 		{
 			get
 			{
-				return new AdoField(Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
+				return new AdoField((ComObject) Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
 			}
 		}
 
@@ -44,7 +44,7 @@ namespace Selmelin.ADOCE
 		{
 			get
 			{
-				return new AdoField(Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
+				return new AdoField((ComObject) Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
 			}
 		}
 

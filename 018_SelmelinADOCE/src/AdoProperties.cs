@@ -33,7 +33,7 @@ namespace Selmelin.ADOCE
 		{
 			get
 			{
-				return new AdoProperty(Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
+				return new AdoProperty((ComObject) Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
 			}
 		}
 
@@ -43,7 +43,7 @@ namespace Selmelin.ADOCE
 			{
 				// A string index makes the component look the property up by name instead of by
 				// position.
-				return new AdoProperty(Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
+				return new AdoProperty((ComObject) Invoke("Item", InvokeFlags.Method | InvokeFlags.PropertyGet, index));
 			}
 		}
 

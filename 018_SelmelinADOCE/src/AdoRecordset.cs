@@ -54,12 +54,12 @@ namespace Selmelin.ADOCE
 		{
 			// Returns a second, separate wrapper over a copy of the recordset, and that wrapper
 			// has its own handle to dispose.
-			return new AdoRecordset(Invoke("Clone", InvokeFlags.Method | InvokeFlags.PropertyGet));
+			return new AdoRecordset((ComObject) Invoke("Clone", InvokeFlags.Method | InvokeFlags.PropertyGet));
 		}
 
 		public AdoRecordset Clone(AdoLockTypeEnum lockType)
 		{
-			return new AdoRecordset(Invoke("Clone", InvokeFlags.Method | InvokeFlags.PropertyGet, lockType));
+			return new AdoRecordset((ComObject) Invoke("Clone", InvokeFlags.Method | InvokeFlags.PropertyGet, lockType));
 		}
 
 		public void Close()
@@ -304,7 +304,7 @@ namespace Selmelin.ADOCE
 			{
 				// Each read wraps a new Fields collection, so keep the result when touching many
 				// columns.
-				return new AdoFields(Invoke("Fields", InvokeFlags.Method | InvokeFlags.PropertyGet));
+				return new AdoFields((ComObject) Invoke("Fields", InvokeFlags.Method | InvokeFlags.PropertyGet));
 			}
 		}
         
@@ -376,7 +376,7 @@ namespace Selmelin.ADOCE
 		{
 			get
 			{
-				return new AdoProperties(Invoke("Properties", InvokeFlags.Method | InvokeFlags.PropertyGet));
+				return new AdoProperties((ComObject) Invoke("Properties", InvokeFlags.Method | InvokeFlags.PropertyGet));
 			}
 		}
 

@@ -15,6 +15,21 @@ namespace Selmelin.CFCOM
 
 		CallMethod					= DISPATCH_METHOD | DISPATCH_PROPERTYGET,
 		GetProperty					= DISPATCH_METHOD | DISPATCH_PROPERTYGET,
-		SetProperty					= DISPATCH_PROPERTYPUT | DISPATCH_PROPERTYPUTREF
+		SetProperty					= DISPATCH_PROPERTYPUT | DISPATCH_PROPERTYPUTREF,
+
+		// Names the wrappers use. Each getter or method, alone or or-ed as the wrappers do, comes
+		// out as GetProperty; each setter as SetProperty.
+		Method						= DISPATCH_METHOD | DISPATCH_PROPERTYGET,
+		PropertyGet					= DISPATCH_PROPERTYGET,
+		PropertyPut					= DISPATCH_PROPERTYPUT,
+		PropertyPutRef				= DISPATCH_PROPERTYPUTREF,
+		DispMethod					= DISPATCH_METHOD,
+		InvokeMethod				= DISPATCH_METHOD,
+		PutRef						= DISPATCH_PROPERTYPUTREF,
+		SetPropertyRef				= DISPATCH_PROPERTYPUTREF,
+		Getter						= GetProperty,
+		Setter						= SetProperty,
+		PropertyGetAlt				= GetProperty,
+		PropertySetAlt				= SetProperty
 	}
 }

@@ -18,8 +18,9 @@ namespace HighScores.ScoreService
     public class Scores : System.Web.Services.Protocols.SoapHttpClientProtocol {
         
         public Scores() {
-            // Default endpoint. Set Url on an instance to reach another server.
-            this.Url = "http://scoreserver.example/snakescores/default.asmx";
+            // The URL setting of the program's config file, else the default endpoint.
+            string urlSetting = System.Configuration.ConfigurationSettings.AppSettings["HighScores.ScoreService.Scores"];
+            this.Url = urlSetting != null ? urlSetting : "http://scoreserver.example/snakescores/default.asmx";
         }
         
         /// <summary>

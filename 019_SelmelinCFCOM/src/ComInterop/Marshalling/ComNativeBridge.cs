@@ -377,6 +377,135 @@ namespace ComInterop.Marshalling
 			return o;
 		}
 
+		private const ushort VT_BYREF		= 0x4000;
+
+		/// <summary>
+		/// Makes a native variant holding the value: arrays go element by element (#3 makes the
+		/// array from its lengths, #6 sets each element), an OutParameter as a by-reference slot
+		/// around its value, a ComObject as its object handle. The caller disposes the handle.
+		/// </summary>
+		internal static int WrapVariant(object value, out IntPtr variant)
+		{
+			variant = IntPtr.Zero;
+			if(value == null)							return O_CreateVariant(VT_EMPTY, out variant);
+			if(value is DBNull)							return O_CreateVariant(VT_NULL, out variant);
+			if(value == Type.Missing)					return O_CreateVariant(VT_ERROR, out variant);
+			if(value is string)							return O_UpdateVariant(VT_BSTR, (string)value, (uint)System.Text.Encoding.UTF8.GetByteCount((string)value), out variant);
+			if(value is Enum)							value = Convert.ToInt32(value);
+			if(value is int)							{ int v = (int)value; return O_UpdateVariant(VT_I4, ref v, 4, out variant); }
+			if(value is short)							{ short v = (short)value; return O_UpdateVariant(VT_I2, ref v, 2, out variant); }
+			if(value is bool)							{ short v = (short)((bool)value ? -1 : 0); return O_UpdateVariant(VT_BOOL, ref v, 2, out variant); }
+			if(value is double)							{ double v = (double)value; return O_UpdateVariant(VT_R8, ref v, 8, out variant); }
+			if(value is float)							{ float v = (float)value; return O_UpdateVariant(VT_R4, ref v, 4, out variant); }
+			if(value is byte)							{ byte v = (byte)value; return O_UpdateVariant(VT_UI1, ref v, 1, out variant); }
+			if(value is DateTime)						{ double v = OleDateConverter.ToOleDate(((DateTime)value).Ticks); return O_UpdateVariant(VT_DATE, ref v, 8, out variant); }
+			if(value is decimal)						{ decimal v = (decimal)value; return O_UpdateVariant(VT_DECIMAL, ref v, 16, out variant); }
+			if(value is VariantCurrency)				{ long v = Decimal.ToOACurrency(((VariantCurrency)value).Value); return O_UpdateVariant(VT_CY, ref v, 8, out variant); }
+			if(value is VariantError)					{ int v = ((VariantError)value).Value; return O_UpdateVariant(VT_ERROR, ref v, 4, out variant); }
+			if(value is ComObject)						return O_UpdateVariant(VT_DISPATCH, ((ComObject)value).Handle, (uint)IntPtr.Size, out variant);
+			if(value is byte[])							return O_UpdateVariant(VT_ARRAY | VT_UI1, (byte[])value, (uint)((byte[])value).Length, out variant);
+			if(value is OutParameter)
+			{
+				IntPtr inner;
+				int hr = WrapVariant(((OutParameter)value).Value, out inner);
+				if(hr < 0) return hr;
+				hr = O_UpdateVariant(VT_BYREF | VT_VARIANT, ref inner, (uint)IntPtr.Size, out variant);
+				O_Dispose(inner);
+				return hr;
+			}
+			Array a = value as Array;
+			if(a == null) return ErrorCodes.DISP_E_BADVARTYPE;
+			int[] lengths = new int[a.Rank];
+			for(int d = 0; d < a.Rank; d++) lengths[d] = a.GetLength(d);
+			int res = O_UpdateVariant(VT_ARRAY | VT_VARIANT, lengths, (uint)(lengths.Length * 4), out variant);
+			int[] index = new int[a.Rank];
+			for(int n = 0; res >= 0 && n < a.Length; n++)
+			{
+				// index counts through the elements with the last dimension fastest
+				for(int d = a.Rank - 1, rest = n; d >= 0; d--) { index[d] = rest % lengths[d]; rest /= lengths[d]; }
+				IntPtr element;
+				res = WrapVariant(a.GetValue(index), out element);
+				if(res >= 0)
+				{
+					res = O_GetElement(variant, index, index.Length, element);
+					O_Dispose(element);
+				}
+			}
+			if(res < 0 && variant != IntPtr.Zero) { O_Dispose(variant); variant = IntPtr.Zero; }
+			return res;
+		}
+
+		/// <summary>
+		/// Reads a native variant back into a managed value: #4 first tells the type and size, then
+		/// fills a buffer of that type; array elements come one by one through #7.
+		/// </summary>
+		internal static int UnwrapVariant(IntPtr variant, out object value)
+		{
+			value = null;
+			ushort type;
+			uint size = 0;
+			int hr = O_GetVariant(variant, out type, IntPtr.Zero, ref size);
+			if(hr < 0) return hr;
+			switch(type)
+			{
+				case VT_EMPTY:		return hr;
+				case VT_NULL:		value = DBNull.Value; return hr;
+				case VT_I2:			{ short v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = v; return hr; }
+				case VT_I4:			{ int v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = v; return hr; }
+				case VT_R4:			{ float v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = v; return hr; }
+				case VT_R8:			{ double v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = v; return hr; }
+				case VT_CY:			{ long v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = new VariantCurrency(Decimal.FromOACurrency(v)); return hr; }
+				case VT_DATE:		{ double v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = new DateTime(OleDateConverter.FromOleDate(v)); return hr; }
+				case VT_ERROR:		{ int v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = new VariantError(v); return hr; }
+				case VT_BOOL:		{ short v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = v != 0; return hr; }
+				case VT_DECIMAL:	{ decimal v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = v; return hr; }
+				case VT_UI1:		{ byte v = 0; hr = O_GetVariant(variant, out type, ref v, ref size); value = v; return hr; }
+				case VT_DISPATCH:
+				{
+					IntPtr v = IntPtr.Zero;
+					hr = O_GetVariant(variant, out type, ref v, ref size);
+					if(hr >= 0 && v != IntPtr.Zero) value = CreateComObject(v);
+					return hr;
+				}
+				case VT_BSTR:
+				{
+					byte[] text = new byte[size];
+					hr = O_GetVariant(variant, out type, text, ref size);
+					value = System.Text.Encoding.Unicode.GetString(text, 0, Math.Max(0, (int)size - 2));
+					return hr;
+				}
+				case VT_ARRAY | VT_UI1:
+				{
+					byte[] bytes = new byte[size];
+					hr = O_GetVariant(variant, out type, bytes, ref size);
+					value = bytes;
+					return hr;
+				}
+				case VT_ARRAY | VT_VARIANT:
+				{
+					int[] lengths = new int[size / 4];
+					hr = O_GetVariant(variant, out type, lengths, ref size);
+					if(hr < 0) return hr;
+					Array a = Array.CreateInstance(typeof(object), lengths);
+					int[] index = new int[lengths.Length];
+					for(int n = 0; hr >= 0 && n < a.Length; n++)
+					{
+						for(int d = lengths.Length - 1, rest = n; d >= 0; d--) { index[d] = rest % lengths[d]; rest /= lengths[d]; }
+						IntPtr element;
+						hr = O_GetElement(variant, index, index.Length, out element);
+						if(hr < 0) break;
+						object item;
+						hr = UnwrapVariant(element, out item);
+						O_Dispose(element);
+						a.SetValue(item, index);
+					}
+					value = a;
+					return hr;
+				}
+			}
+			return ErrorCodes.DISP_E_BADVARTYPE;
+		}
+
 		/// <summary>
 		/// Converts between DateTime ticks and OLE Automation dates, where the whole part counts
 		/// days from the OLE base and the fraction is the time of day.

@@ -1,0 +1,1 @@
+<%@ Application Inherits="PdaData.Global" Language="C#" %>
