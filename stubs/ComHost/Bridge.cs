@@ -61,6 +61,9 @@ namespace ComHost
 
         static Variant Var(IntPtr h) { return Handles.Get<Variant>(h); }
 
+        /// <summary>The server object behind an object handle (a ComObject's Handle).</summary>
+        public static object Target(IntPtr handle) { return Handles.Get<Ref>(handle).Target; }
+
         // #1: a variant without a value: VT_EMPTY (null), VT_NULL (DBNull), VT_ERROR (a missing argument)
         static IntPtr CreateVariant(IntPtr type, IntPtr pVariant, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
@@ -116,7 +119,7 @@ namespace ComHost
         static IntPtr GetVariant(IntPtr h, IntPtr pType, IntPtr p, IntPtr pSize, IntPtr e, IntPtr f)
         {
             Variant var = Var(h);
-            object v = var.Value is ByRef ? ((ByRef)var.Value).Value : var.Value;
+            object v = var.Value;
             byte[] data;
             ushort vt = TypeOf(v);
             switch (vt)
@@ -137,7 +140,8 @@ namespace ComHost
                     Buffer.BlockCopy(new[] { bits[3], bits[2], bits[0], bits[1] }, 0, data, 0, 16);
                     break;
                 case VT_BSTR: data = Encoding.Unicode.GetBytes((string)v + "\0"); break;
-                case VT_DISPATCH: data = BitConverter.GetBytes((long)var.Issue(v)); break;
+                case VT_DISPATCH: data = BitConverter.GetBytes((long)var.Issue(new Ref(v))); break;
+                case VT_BYREF | VT_VARIANT: data = BitConverter.GetBytes((long)var.Issue(new Variant(((ByRef)v).Value))); break;
                 case VT_ARRAY | VT_UI1: data = (byte[])v; break;
                 case VT_ARRAY | VT_VARIANT:
                     Array a = (Array)v;
@@ -156,6 +160,7 @@ namespace ComHost
         internal static ushort TypeOf(object v)
         {
             if (v == null) return VT_EMPTY;
+            if (v is ByRef) return VT_BYREF | VT_VARIANT;
             if (v is DBNull) return VT_NULL;
             if (v == Type.Missing || v is ErrorWrapper) return VT_ERROR;
             if (v is string) return VT_BSTR;
@@ -177,8 +182,7 @@ namespace ComHost
         // #5
         static IntPtr Dispose(IntPtr h, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
-            Variant v = Handles.Remove(h) as Variant;
-            if (v != null) v.Release();
+            Handles.Release(h);
             return IntPtr.Zero;
         }
 
@@ -199,14 +203,13 @@ namespace ComHost
         // #7: a new variant with one element of an array variant
         static IntPtr GetElement(IntPtr h, IntPtr pIndex, IntPtr count, IntPtr pVariant, IntPtr e, IntPtr f)
         {
-            object v = ((Array)Var(h).Value).GetValue(Index(pIndex, count));
-            return Ok(pVariant, Handles.Add(new Variant(v is ByRef ? ((ByRef)v).Value : v)));
+            return Ok(pVariant, Handles.Add(new Variant(((Array)Var(h).Value).GetValue(Index(pIndex, count)))));
         }
 
         // #8: an object by ProgID or {CLSID}
         static IntPtr CreateByName(IntPtr pName, IntPtr pDispatch, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
-            return Ok(pDispatch, Handles.Add(new Ref(Servers.Create(Utf8(pName)))));
+            return Ok(pDispatch, Handles.Add(new Ref(Registry.Create(Utf8(pName)))));
         }
 
         // #9: calls a member by name; a failure hands back its text as a string variant
@@ -226,6 +229,8 @@ namespace ComHost
                 if (!string.IsNullOrEmpty(x.Message)) Marshal.WriteIntPtr(pExcep, Handles.Add(new Variant(x.Message)));
                 return (IntPtr)x.HResult;
             }
+            // the call is over: each by-reference slot now holds the value the callee left in it
+            for (int i = 0; i < list.Length; i++) if (list[i] is ByRef) list[i] = ((ByRef)list[i]).Value;
             if (returns) Marshal.WriteIntPtr(pResult, Handles.Add(new Variant(result)));
             return IntPtr.Zero;
         }
@@ -288,7 +293,7 @@ namespace ComHost
         // #18: an ActiveX control by ProgID, made a child of the given window
         static IntPtr CreateControl(IntPtr parent, IntPtr pName, IntPtr pHwnd, IntPtr pDispatch, IntPtr e, IntPtr f)
         {
-            Control control = Servers.Create(Utf8(pName)) as Control;
+            Control control = Registry.Create(Utf8(pName)) as Control;
             if (control == null) throw new Fault(Fault.E_NOINTERFACE, null);
             Control owner = Control.FromHandle(parent);
             if (owner != null)
@@ -304,7 +309,7 @@ namespace ComHost
         static IntPtr InterfaceOf(IntPtr h, IntPtr pName, IntPtr pIid, IntPtr d, IntPtr e, IntPtr f)
         {
             object target = Handles.Get<Ref>(h).Target;
-            ComServerAttribute info = Servers.Info(target.GetType());
+            ComServerAttribute info = Registry.Info(target.GetType());
             if (pName != IntPtr.Zero)
                 Marshal.WriteIntPtr(pName, Marshal.StringToHGlobalUni(info != null && info.Interface != null ? info.Interface : target.GetType().Name));
             if (pIid != IntPtr.Zero && info != null && info.Iid != null)
@@ -315,7 +320,7 @@ namespace ComHost
         // #20: the host records the licence text; it makes nothing licensed
         static IntPtr AddLicense(IntPtr pText, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
-            lock (Servers.Licenses) Servers.Licenses.Add(Utf8(pText));
+            lock (Registry.Licenses) Registry.Licenses.Add(Utf8(pText));
             return IntPtr.Zero;
         }
 

@@ -68,10 +68,10 @@ namespace ComHost
         public readonly object Value;
         List<IntPtr> issued;
 
-        /// <summary>An object handle for the value, held by this variant until it is disposed.</summary>
-        public IntPtr Issue(object target)
+        /// <summary>A handle for a part of the value (an object, a by-reference slot's variant), held by this variant until it is disposed.</summary>
+        public IntPtr Issue(object part)
         {
-            IntPtr h = Handles.Add(new Ref(target));
+            IntPtr h = Handles.Add(part);
             (issued = issued ?? new List<IntPtr>()).Add(h);
             return h;
         }
@@ -115,32 +115,27 @@ namespace ComHost
             return (T)o;
         }
 
-        public static object Remove(IntPtr h)
-        {
-            object o;
-            lock (table) { table.TryGetValue((long)h, out o); table.Remove((long)h); }
-            return o;
-        }
-
         public static void Release(IntPtr h)
         {
             lock (table)
             {
                 object o;
-                if (table.TryGetValue((long)h, out o) && o is Ref && --((Ref)o).Count <= 0) table.Remove((long)h);
+                if (!table.TryGetValue((long)h, out o) || o is Ref && --((Ref)o).Count > 0) return;
+                table.Remove((long)h);
+                if (o is Variant) ((Variant)o).Release();
             }
         }
     }
 
     /// <summary>The servers: every class of this assembly marked [ComServer].</summary>
-    public static class Servers
+    public static class Registry
     {
         public static readonly List<string> Licenses = new List<string>();
         static readonly Dictionary<string, Type> byName = new Dictionary<string, Type>(StringComparer.OrdinalIgnoreCase);
 
-        static Servers()
+        static Registry()
         {
-            foreach (Type t in typeof(Servers).Assembly.GetTypes())
+            foreach (Type t in typeof(Registry).Assembly.GetTypes())
             {
                 ComServerAttribute a = Info(t);
                 if (a == null) continue;
@@ -296,8 +291,8 @@ namespace ComHost
                 }
                 finally
                 {
-                    Handles.Remove(wparam);
-                    Handles.Remove(lparam);
+                    Handles.Release(wparam);
+                    Handles.Release(lparam);
                 }
             }
         }

@@ -10,8 +10,8 @@ using Xunit;
 
 namespace Setup.Tests
 {
-	// Runs Setup's Main on a registry of its own (MONO_REGISTRY_PATH) whose keys name temp folders;
-	// the source folders sit beside Setup.exe, where the program looks for them.
+	// Runs Setup's Main on a registry of its own (MONO_REGISTRY_PATH, in the output folder) whose keys
+	// name temp folders; the source folders sit beside Setup.exe, where the program looks for them.
 	public class SetupTests : IDisposable
 	{
 		static readonly string Tmp = Path.Combine(Path.GetTempPath(), "setup-" + Guid.NewGuid().ToString("N"));
@@ -22,7 +22,7 @@ namespace Setup.Tests
 
 		static SetupTests()
 		{
-			Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Tmp, "registry"));
+			Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Exe, "registry"));
 		}
 
 		public SetupTests()
@@ -43,9 +43,7 @@ namespace Setup.Tests
 			Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE", false);
 			foreach (string d in new[] { "dotnet", "XSL", "armv4" })
 				Directory.Delete(Path.Combine(Exe, d), true);
-			Directory.Delete(Tmp + "/vs", true);
-			Directory.Delete(Tmp + "/appdata", true);
-			Directory.Delete(Tmp + "/ce", true);
+			Directory.Delete(Tmp, true);
 		}
 
 		static void Put(string file)

@@ -66,10 +66,10 @@ namespace C1.Win.C1Chart
 			Pen p = new Pen(m_color, m_thickness);
 			switch (m_pattern)
 			{
-				case LinePatternEnum.Dash: p.DashStyle = DashStyle.Dash; break;
-				case LinePatternEnum.Dot: p.DashStyle = DashStyle.Dot; break;
-				case LinePatternEnum.DashDot: p.DashStyle = DashStyle.DashDot; break;
-				case LinePatternEnum.DashDotDot: p.DashStyle = DashStyle.DashDotDot; break;
+				case LinePatternEnum.Dash: p.DashStyle = System.Drawing.Drawing2D.DashStyle.Dash; break;
+				case LinePatternEnum.Dot: p.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot; break;
+				case LinePatternEnum.DashDot: p.DashStyle = System.Drawing.Drawing2D.DashStyle.DashDot; break;
+				case LinePatternEnum.DashDotDot: p.DashStyle = System.Drawing.Drawing2D.DashStyle.DashDotDot; break;
 			}
 			return p;
 		}

@@ -412,7 +412,7 @@ namespace C1.Win.C1Chart
           }
           else
           {
-            PlotArea pa = _chart.ChartArea.PlotArea._plotarea;
+            ChartPlot pa = _chart.ChartArea.PlotArea._plotarea;
             compassvector = noCache.getUnitOffsets(m_attachData.X,m_attachData.Y,(pa._left + pa._right)/2,(pa._top + pa._bottom)/2).ToPointF();
           }
           break;
@@ -423,7 +423,7 @@ namespace C1.Win.C1Chart
           }
           else
           {
-            PlotArea pa = _chart.ChartArea.PlotArea._plotarea;
+            ChartPlot pa = _chart.ChartArea.PlotArea._plotarea;
             compassvector = noCache.getUnitOffsets(m_attachData.X,m_attachData.Y,(pa._left + pa._right)/2,(pa._top + pa._bottom)/2).ToPointF();
           }
           break;

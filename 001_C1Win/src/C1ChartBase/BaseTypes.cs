@@ -9,6 +9,7 @@ using System.Text;
 using System.Xml;
 using System.Xml.Serialization;
 using C1.Util.Styles;
+using C1.Win.C1Chart;
 
 namespace XmlC1ChartUpdater { }
 namespace C1.Win.C1ChartForms { }
@@ -163,7 +164,7 @@ namespace C1.Win.C1ChartBase
 	/// </summary>
 	public class baseChartRect : iChartRect
 	{
-		internal object m_owner;
+		internal iChartRect m_owner;
 		internal baseChartStyle m_ChartStyle;
 		internal string m_text = string.Empty;
 		internal Point m_location;
@@ -174,7 +175,7 @@ namespace C1.Win.C1ChartBase
 		internal int m_regionCode;
 
 		public baseChartRect(baseChartStyle style) : this(style, null) { }
-		public baseChartRect(baseChartStyle style, object owner) { m_ChartStyle = style; m_owner = owner; }
+		public baseChartRect(baseChartStyle style, iChartRect owner) { m_ChartStyle = style; m_owner = owner; }
 
 		internal void fromOther(baseChartRect o)
 		{
@@ -192,8 +193,8 @@ namespace C1.Win.C1ChartBase
 		public baseChartStyle Style { get { return m_ChartStyle; } }
 
 		internal void NotifyChanges() { Invalidate(); }
-		public void Invalidate() { iChartRect o = m_owner as iChartRect; if (o != null) o.Invalidate(); }
-		public void Invalidate(Rectangle r) { iChartRect o = m_owner as iChartRect; if (o != null) o.Invalidate(r); }
+		public void Invalidate() { if (m_owner != null) m_owner.Invalidate(); }
+		public void Invalidate(Rectangle r) { if (m_owner != null) m_owner.Invalidate(r); }
 
 		public Point Location
 		{
@@ -241,7 +242,7 @@ namespace C1.Win.C1ChartBase
 	public class baseChartTitle : baseChartRect
 	{
 		CompassEnum m_compass = CompassEnum.North;
-		public baseChartTitle(baseChartStyle style, object owner) : base(style, owner) { }
+		public baseChartTitle(baseChartStyle style, iChartRect owner) : base(style, owner) { }
 		public CompassEnum Compass { get { return m_compass; } set { m_compass = value; NotifyChanges(); } }
 
 		/// <summary>True when the title shows (visible, with text).</summary>

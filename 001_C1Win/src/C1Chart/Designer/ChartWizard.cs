@@ -27,7 +27,7 @@ namespace C1.Win.C1Chart.Designer
 		#region IChartWizard implemetation
 		public void Apply(WizardProps wp)
 		{
-			m_chart.ChartGroups[0].ChartType = wp.ChartType;
+			m_chart.ChartGroups[0].ChartType = (Chart2DTypeEnum)wp.ChartType;
 			m_chart.ChartGroups[0].Stacked = wp.Stacked;
 			
 			m_chart.ChartArea.Inverted = wp.Inverted;
@@ -96,7 +96,7 @@ namespace C1.Win.C1Chart.Designer
 					{
 						cds.SymbolStyle.Shape = SymbolShapeEnum.None;
 					}
-					cds.FitType = wp.Fit;
+					cds.FitType = (FitTypeEnum)wp.Fit;
 					if(wp.Sliced)
 					{
 						if(allSeriesNotOffset)
@@ -139,7 +139,7 @@ namespace C1.Win.C1Chart.Designer
 		/// </summary>
 		public bool Test(WizardProps wp)
 		{
-			Chart2DTypeEnum type = wp.ChartType;
+			Chart2DTypeEnum type = (Chart2DTypeEnum)wp.ChartType;
 			if(m_chart.ChartGroups[0].ChartType != type)
 				return false;
 
@@ -159,7 +159,7 @@ namespace C1.Win.C1Chart.Designer
 				{
 					if(wp.Lines)
 					{
-						if(type == Chart2DTypeEnum.XYPlot && cds.FitType != wp.Fit)
+						if(type == Chart2DTypeEnum.XYPlot && cds.FitType != (FitTypeEnum)wp.Fit)
 							return false;
 						if(cds.LineStyle.Color.Equals(Color.Transparent))
 							return false;
@@ -223,7 +223,7 @@ namespace C1.Win.C1Chart.Designer
 		}
 		public ChartType GetChartType()
 		{
-			return m_chart.ChartGroups[0].ChartType;
+			return (ChartType)m_chart.ChartGroups[0].ChartType;
 		}
 		public void SetDataObject(object obj)
 		{

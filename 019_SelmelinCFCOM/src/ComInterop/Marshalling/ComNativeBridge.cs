@@ -467,6 +467,16 @@ namespace ComInterop.Marshalling
 					if(hr >= 0 && v != IntPtr.Zero) value = CreateComObject(v);
 					return hr;
 				}
+				case VT_BYREF | VT_VARIANT:
+				{
+					// an event's by-reference argument: the handler sets its Value
+					IntPtr inner = IntPtr.Zero;
+					hr = O_GetVariant(variant, out type, ref inner, ref size);
+					object v = null;
+					if(hr >= 0) hr = UnwrapVariant(inner, out v);
+					value = new OutParameter(v);
+					return hr;
+				}
 				case VT_BSTR:
 				{
 					byte[] text = new byte[size];
