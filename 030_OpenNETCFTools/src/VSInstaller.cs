@@ -263,7 +263,7 @@ namespace OpenNETCF.Tools
 				string unsupportedControlsFile = sdkPath + @"\ConnectionManager\Bin\Images\Smartphone\2003\1033\UnsupportedControls.txt";
 				// The placeholder is replaced either way, so a second run finds no marker and
 				// leaves the stylesheet unchanged.
-				if (File.Exists(unsupportedControlsFile.Replace('\\', Path.DirectorySeparatorChar)))
+				if (File.Exists(unsupportedControlsFile))
 					xml = xml.Replace("[#SMARTPHONE_CONFIG!]", sSettingsText);
 				else
 					xml = xml.Replace("[#SMARTPHONE_CONFIG!]", "");

@@ -17,6 +17,13 @@ namespace HighScores.Tests
     {
         readonly Servers servers = new Servers();
 
+        // Under Mono the first assembly that reads the settings picks the config file: read them here
+        // first, so the proxy finds its URL setting in this test's config file (as in the program's).
+        static HighScoresTests()
+        {
+            System.Configuration.ConfigurationSettings.AppSettings.Get(0);
+        }
+
         public void Dispose() { servers.Dispose(); }
 
         static string Line(DataRow r) { return r[1] + " " + r[2] + " " + r[3]; }

@@ -104,7 +104,7 @@ namespace C1.Win.C1Chart
 				if (_plotarea.Visible) pc.Draw(g);
 			}
 			if (_plotarea.Visible && ps.Border.BorderStyle != C1.Win.C1ChartBase.BorderStyleEnum.None)
-				ps.Draw(g, plot, null, null);
+				ps.utilStyle().RenderBorder(g, plot);
 			foreach (ChartAxis a in AllAxes) a.Draw(g, plot);
 		}
 	}

@@ -271,10 +271,11 @@ namespace C1.Win.C1Chart
 			//1. First weed out duplicates.
 			int	duplicates = 0;
 			i = 1;
-			// This counts the entries to drop, namely repeats and out-of-range values, from the
-			// second entry on. For example, with 1, 1, 5, 9 and a range of 2 to 8, entries 1, 1
-			// and 9 count as dropped, so the new arrays hold one slot for 5. The first entry is
-			// never counted here even when it is out of range.
+			// This counts the entries to drop, namely repeats and out-of-range values. For
+			// example, with 1, 1, 5, 9 and a range of 2 to 8, entries 1, 1 and 9 count as
+			// dropped, so the new arrays hold one slot for 5.
+			if (cnt > 0 && (vals[0] < fmin || vals[0] > fmax))
+				++duplicates;
 			for (;i<cnt;i++)
 			{
 				if (vals[i] == vals[i-1] || vals[i] < fmin || vals[i] > fmax)

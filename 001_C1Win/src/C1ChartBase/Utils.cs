@@ -1273,9 +1273,6 @@ namespace C1.Win.C1ChartBase
 			}
 
 			baseChartStyle newBase = new baseChartStyle( newStyle, inherits );
-			// The constructor already subscribes OnC1StyleChanged, so this second subscription
-			// makes each change raise StyleChanged twice on the new wrapper.
-			newBase.m_style.StyleChanged += new C1.Util.Styles.StyleEventHandler(newBase.OnC1StyleChanged);
 
 			return newBase;
 		}

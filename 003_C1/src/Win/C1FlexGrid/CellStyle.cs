@@ -383,7 +383,7 @@ namespace C1.Win.C1FlexGrid
 				str += string.Format("ForeColor:{0};", Types.ToString(ForeColor));
 
 			if((seFlags & StyleElementFlags.Margins) != 0)
-				str += string.Format("Margins:{0};", Types.ToString(Margins));
+				str += string.Format("Margins:{0},{1},{2},{3};", Margins.Left, Margins.Right, Margins.Top, Margins.Bottom);
 
 			if((seFlags & StyleElementFlags.TextAlign) != 0)
 				str += string.Format("TextAlign:{0};", Types.ToString(TextAlign));
@@ -444,7 +444,8 @@ namespace C1.Win.C1FlexGrid
 				s = GetStyleElement(str, "Margins");
 				if(s != null)
 				{
-					Margins = (Margins)Types.FromString(s, typeof(Margins));
+					string[] m = s.Split(',');
+					Margins = new Margins(int.Parse(m[0]), int.Parse(m[1]), int.Parse(m[2]), int.Parse(m[3]));
 				}
 				s = GetStyleElement(str, "ImageAlign");
 				if(s != null)

@@ -65,13 +65,13 @@ namespace C1.Win.C1FlexGrid
 		}
 		internal abstract RowCol NewItem();
 
-		internal RowCol Item(int index)
+		internal RowCol At(int index)
 		{
 			return (RowCol)_items[index];
 		}
 		public RowCol this[int index]
 		{
-			get { return Item(index); }
+			get { return At(index); }
 		}
 
 		public int Count
@@ -87,7 +87,7 @@ namespace C1.Win.C1FlexGrid
 				if (!added)
 				{
 					for (int i = value; i < _items.Count; i++)
-						OnRemove(Item(i));
+						OnRemove(At(i));
 					_items.RemoveRange(value, _items.Count - value);
 					if (_fixed > value) _fixed = value;
 					if (_fixed + _frozen > value) _frozen = value - _fixed;
@@ -146,7 +146,7 @@ namespace C1.Win.C1FlexGrid
 			while (lo <= hi)
 			{
 				int mid = (lo + hi) / 2;
-				RowCol rc = Item(mid);
+				RowCol rc = At(mid);
 				if (position < rc._pos) hi = mid - 1;
 				else if (position >= rc._pos + rc.SizeDisplay) lo = mid + 1;
 				else return mid;
@@ -168,7 +168,7 @@ namespace C1.Win.C1FlexGrid
 		}
 		internal void RemoveAt(int index)
 		{
-			OnRemove(Item(index));
+			OnRemove(At(index));
 			_items.RemoveAt(index);
 			if (_fixed > _items.Count) _fixed = _items.Count;
 			if (_fixed + _frozen > _items.Count) _frozen = _items.Count - _fixed;
@@ -186,7 +186,7 @@ namespace C1.Win.C1FlexGrid
 			int pos = 0;
 			for (int i = 0; i < _items.Count; i++)
 			{
-				RowCol rc = Item(i);
+				RowCol rc = At(i);
 				rc._coll = this;
 				rc._index = i;
 				rc._pos = pos;
@@ -302,7 +302,7 @@ namespace C1.Win.C1FlexGrid
 		}
 		public new Row this[int index]
 		{
-			get { return (Row)Item(index); }
+			get { return (Row)At(index); }
 		}
 		/// <summary>Inserts an empty row at the index (Count appends).</summary>
 		public Row Insert(int index)
@@ -337,7 +337,7 @@ namespace C1.Win.C1FlexGrid
 		}
 		public new Column this[int index]
 		{
-			get { return (Column)Item(index); }
+			get { return (Column)At(index); }
 		}
 		public Column this[string name]
 		{
@@ -353,7 +353,7 @@ namespace C1.Win.C1FlexGrid
 		public int GetLastVisible()
 		{
 			for (int i = _items.Count - 1; i >= 0; i--)
-				if (Item(i).SizeDisplay > 0)
+				if (At(i).SizeDisplay > 0)
 					return i;
 			return -1;
 		}

@@ -251,7 +251,7 @@ namespace C1.Util.Styles
 			return new SolidBrush(c1);
 		}
 
-		void RenderBorder(Graphics g, Rectangle r)
+		internal void RenderBorder(Graphics g, Rectangle r)
 		{
 			BorderSpec b = Border;
 			int w = BorderWidth;
@@ -331,12 +331,14 @@ namespace C1.Util.Styles
 		readonly ArrayList m_order = new ArrayList();
 		int m_unnamed;
 
+		static readonly SolidBrush DefaultBack = new SolidBrush(SystemColors.Control), DefaultFore = new SolidBrush(SystemColors.ControlText);
+
 		internal static object Default(StyleAttributesEnum attr)
 		{
 			switch (attr)
 			{
-				case StyleAttributesEnum.BackColor: return new SolidBrush(SystemColors.Control);
-				case StyleAttributesEnum.ForeColor: return new SolidBrush(SystemColors.ControlText);
+				case StyleAttributesEnum.BackColor: return DefaultBack;
+				case StyleAttributesEnum.ForeColor: return DefaultFore;
 				case StyleAttributesEnum.Opaque: return false;
 				case StyleAttributesEnum.Font: return System.Windows.Forms.Control.DefaultFont;
 				case StyleAttributesEnum.Trimming: return StringTrimming.None;
