@@ -90,6 +90,7 @@ namespace InTheHand.Windows.Forms
 		/// Fields must keep this exact order and sequential layout, because PtrToStructure fills
 		/// them in sequence from the block the message points to.
 		/// </summary>
+		[StructLayout(LayoutKind.Sequential)]
 		private class NHDR
 		{
 			private IntPtr hwndFrom;

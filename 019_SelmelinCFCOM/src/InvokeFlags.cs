@@ -17,7 +17,7 @@ namespace Selmelin.CFCOM
 		GetProperty					= DISPATCH_METHOD | DISPATCH_PROPERTYGET,
 		SetProperty					= DISPATCH_PROPERTYPUT | DISPATCH_PROPERTYPUTREF,
 
-		// Names the wrappers use. Each getter or method, alone or or-ed as the wrappers do, comes
+		// Names the wrappers use. Each getter or method, alone or combined as the wrappers do, comes
 		// out as GetProperty; each setter as SetProperty.
 		Method						= DISPATCH_METHOD | DISPATCH_PROPERTYGET,
 		PropertyGet					= DISPATCH_PROPERTYGET,

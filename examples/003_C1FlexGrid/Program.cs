@@ -3,7 +3,7 @@ using System.Drawing;
 using System.Windows.Forms;
 using C1.Win.C1FlexGrid;
 
-// A form with a grid of typed columns: text, a price (currency format), a quantity, a check box
+// A form with a grid of typed columns: text, a price (two decimals), a quantity, a check box
 // column and a date; a frozen first column, a styled row and an image in a cell.
 // "GridExample out.png" saves the form's image instead of showing it.
 static class Program
@@ -31,7 +31,7 @@ static class Program
 		}
 		grid.Cols[0].Width = 30;
 		grid.Cols["Product"].Width = 140;
-		grid.Cols["Price"].Format = "C2";
+		grid.Cols["Price"].Format = "0.00";
 		grid.Cols["Since"].Format = "yyyy-MM-dd";
 
 		string[] products = { "Apples", "Pears", "Plums", "Cherries", "Grapes", "Lemons", "Limes", "Figs", "Dates", "Kiwis", "Melons", "Peaches" };

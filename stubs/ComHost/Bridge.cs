@@ -14,7 +14,7 @@ namespace ComHost
         [UnmanagedFunctionPointer(CallingConvention.Cdecl)]
         delegate IntPtr Slot(IntPtr a, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f);
 
-        const int S_OK = 0, E_FAIL = unchecked((int)0x80004005), E_POINTER = unchecked((int)0x80004003);
+        const int S_OK = 0, E_FAIL = unchecked((int)0x80004005);
         internal const ushort VT_EMPTY = 0, VT_NULL = 1, VT_I2 = 2, VT_I4 = 3, VT_R4 = 4, VT_R8 = 5, VT_CY = 6, VT_DATE = 7,
             VT_BSTR = 8, VT_DISPATCH = 9, VT_ERROR = 10, VT_BOOL = 11, VT_VARIANT = 12, VT_DECIMAL = 14, VT_UI1 = 17,
             VT_ARRAY = 0x2000, VT_BYREF = 0x4000;
@@ -41,6 +41,12 @@ namespace ComHost
                 };
                 Marshal.WriteIntPtr(table, i * IntPtr.Size, Marshal.GetFunctionPointerForDelegate(slots[i]));
             }
+            DocList.Fill(table);
+            Marshal.WriteIntPtr(table, (IntPtr)1);
+            // once this domain goes, the native side stops calling in (finalizers still release handles)
+            EventHandler stop = (s, e) => Marshal.WriteIntPtr(table, IntPtr.Zero);
+            AppDomain.CurrentDomain.DomainUnload += stop;
+            AppDomain.CurrentDomain.ProcessExit += stop;
         }
 
         static IntPtr Ok(IntPtr outPtr, IntPtr value)
@@ -280,13 +286,13 @@ namespace ComHost
         // #16, #17: event connection of an object to a MessageWindow
         static IntPtr Advise(IntPtr h, IntPtr hwnd, IntPtr pCookie, IntPtr d, IntPtr e, IntPtr f)
         {
-            Marshal.WriteInt32(pCookie, Events.Connect(Handles.Get<Ref>(h).Target, hwnd));
+            Marshal.WriteInt32(pCookie, ComEvents.Connect(Handles.Get<Ref>(h).Target, hwnd));
             return IntPtr.Zero;
         }
 
         static IntPtr Unadvise(IntPtr h, IntPtr cookie, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
-            Events.Disconnect((int)cookie);
+            ComEvents.Disconnect((int)cookie);
             return IntPtr.Zero;
         }
 
@@ -364,7 +370,7 @@ namespace ComHost
         static IntPtr DestroyWindow(IntPtr hwnd, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
             Control control = Control.FromHandle(hwnd);
-            if (control == null) return IntPtr.Zero;
+            if (control == null) return DocList.Destroy(hwnd);
             control.Dispose();
             return (IntPtr)1;
         }

@@ -1,5 +1,9 @@
 // Stands in for the COM runtime's bookkeeping behind the native stand-in: handles, variants,
 // object references, servers by ProgID, calls by name, enumerators, events and error texts.
+// A new server is a public class in Servers/ marked [ComServer("Its.ProgID", ...)], with public
+// properties and methods named as callers invoke them: optional parameters for optional arguments,
+// ref parameters for by-reference ones, IEnumerable for _NewEnum, Fault for failures,
+// ComEvents.Fire for events; an ActiveX control (#18) is a Windows Forms Control subclass.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -111,7 +115,7 @@ namespace ComHost
         {
             object o;
             lock (table) table.TryGetValue((long)h, out o);
-            if (!(o is T)) throw new Fault(unchecked((int)0x80004003), null);
+            if (!(o is T)) throw new Fault(unchecked((int)0x80004003), null); // E_POINTER: no such handle
             return (T)o;
         }
 
@@ -255,7 +259,7 @@ namespace ComHost
     /// WM_USER with WParam a variant array [name, error code, error text] and LParam a variant
     /// array of the arguments. By-reference arguments come back from the handler's write-back.
     /// </summary>
-    public static class Events
+    public static class ComEvents
     {
         const int WM_USER = 0x0400;
         static readonly Dictionary<int, KeyValuePair<object, IntPtr>> links = new Dictionary<int, KeyValuePair<object, IntPtr>>();

@@ -6,6 +6,8 @@ using C1.Win.C1Chart;
 using Xunit;
 using ChartLabel = C1.Win.C1Chart.Label;
 
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 public class ChartTests
 {
 	static C1Chart NewChart(params double[][] ys)
@@ -130,9 +132,25 @@ public class ChartTests
 			vl.Text = "v" + v;
 		}
 		double[] vals; string[] texts;
+		chart.GetImage().Dispose();
 		y._axis.Annotations(out vals, out texts);
 		Assert.Equal(new double[] { 2, 4 }, vals);
 		Assert.Equal(new string[] { "v2", "v4" }, texts);
+	}
+
+	[Fact]
+	public void InvertedAreaPutsXOnTheLeftAndY2OnTop()
+	{
+		C1Chart chart = NewChart(new double[] { 1, 2 });
+		chart.ChartArea.AxisY2.Visible = true;
+		chart.ChartArea.Inverted = true;
+		chart.GetImage().Dispose();
+		Rectangle plot = new Rectangle(chart.ChartArea.PlotArea.Location, chart.ChartArea.PlotArea.Size);
+		Assert.True(chart.ChartArea.AxisX.GetAxisRect().Right <= plot.Left);
+		Assert.True(chart.ChartArea.AxisY.GetAxisRect().Top >= plot.Bottom);
+		Assert.True(chart.ChartArea.AxisY2.GetAxisRect().Bottom <= plot.Top);
+		Point p = PointOf(chart, 0, 1); // (2, 2): top of the X range, right of the Y range
+		Assert.Equal(plot.Top, p.Y);
 	}
 
 	[Fact]

@@ -17,11 +17,11 @@ namespace HighScores.Tests
     {
         readonly Servers servers = new Servers();
 
-        // Under Mono the first assembly that reads the settings picks the config file: read them here
-        // first, so the proxy finds its URL setting in this test's config file (as in the program's).
+        // Mono's test host opens the settings of the first assembly that asks; ask here first, so that the
+        // proxy finds the URL setting in this test's config file.
         static HighScoresTests()
         {
-            System.Configuration.ConfigurationSettings.AppSettings.Get(0);
+            System.Configuration.ConfigurationManager.AppSettings.Get(0);
         }
 
         public void Dispose() { servers.Dispose(); }

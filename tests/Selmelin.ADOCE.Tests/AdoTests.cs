@@ -202,7 +202,7 @@ public class ComRuntimeTests
             ComEventArgs seen = null;
             o.ComEvent += (s, e) => { seen = e; ((OutParameter)e.Parameters[1]).Value = "done"; };
             var slot = new ByRef("start");
-            Events.Fire(Bridge.Target(o.Handle), "Notice", 7, slot);
+            ComEvents.Fire(Bridge.Target(o.Handle), "Notice", 7, slot);
             Assert.Equal("Notice", seen.Name);
             Assert.Equal(7, seen.Parameters[0]);
             Assert.Equal("done", slot.Value);
@@ -215,7 +215,7 @@ public class ComRuntimeTests
         using (var o = new ComObject("ADOCE.Connection.3.1"))
         {
             o.ComEvent += (s, e) => { throw new ComException(ErrorCodes.E_INVALIDARG, "refused"); };
-            var f = Assert.Throws<Fault>(() => Events.Fire(Bridge.Target(o.Handle), "Notice"));
+            var f = Assert.Throws<Fault>(() => ComEvents.Fire(Bridge.Target(o.Handle), "Notice"));
             Assert.Equal(ErrorCodes.E_INVALIDARG, f.HResult);
             Assert.EndsWith("refused", f.Message);
         }

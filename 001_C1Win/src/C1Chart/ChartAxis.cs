@@ -87,8 +87,19 @@ namespace C1.Win.C1Chart
 		internal bool _isCircular { get { return false; } }
 		internal bool _isCartesian { get { return !_isCircular; } }
 		internal bool isVertical { get { return _isAxisX == (m_area != null && m_area.Inverted); } }
-		/// <summary>Vertical axes on the far side: East; horizontal ones: North.</summary>
-		bool FarSide { get { return isVertical ? m_compass == CompassEnum.East : m_compass == CompassEnum.North; } }
+		/// <summary>
+		/// Whether the axis stands on the plot's far side (right or top): East for a vertical axis,
+		/// North for a horizontal one; a compass of the other orientation (an inverted area) puts Y2 far.
+		/// </summary>
+		internal bool FarSide
+		{
+			get
+			{
+				bool ew = m_compass == CompassEnum.East || m_compass == CompassEnum.West;
+				if (isVertical == ew) return m_compass == (isVertical ? CompassEnum.East : CompassEnum.North);
+				return m_id == AxisIdEnum.Y2;
+			}
+		}
 		#endregion
 
 		#region scale
@@ -208,7 +219,6 @@ namespace C1.Win.C1Chart
 				}
 				return (double[])l.ToArray(typeof(double));
 			}
-			ChartGridStyle gs = major ? m_gridMajor : m_gridMinor;
 			double step = major ? m_unitMajor : m_unitMinor;
 			if (!(step > 0) || (m_max - m_min) / step > 1000) return new double[0];
 			int digits = Math.Max(0, Math.Min(15, 1 - (int)Math.Floor(Math.Log10(step))));
@@ -267,7 +277,6 @@ namespace C1.Win.C1Chart
 		#endregion
 
 		#region layout and drawing
-		bool Shows { get { return m_visible; } }
 		int TickOut(TickMarksEnum t, int len) { return (t == TickMarksEnum.Outside || t == TickMarksEnum.Cross) ? len : 0; }
 
 		SizeF MaxAnnoSize(Graphics g)
@@ -294,7 +303,7 @@ namespace C1.Win.C1Chart
 		/// <summary>The space this axis takes beside the plot (across the axis), in pixels.</summary>
 		internal int Extent(Graphics g)
 		{
-			if (!Shows) return 0;
+			if (!m_visible) return 0;
 			calculateParameters(g);
 			SizeF a = MaxAnnoSize(g), t = TitleSize(g);
 			int e = Math.Max(m_thickness, 1) + Math.Max(TickOut(m_tickMajor, TickMajorLength), TickOut(m_tickMinor, TickMinorLength)) + Gap;
@@ -306,7 +315,7 @@ namespace C1.Win.C1Chart
 		/// <summary>Half the largest annotation along the axis: what overhangs the plot's ends.</summary>
 		internal int Overhang(Graphics g)
 		{
-			if (!Shows) return 0;
+			if (!m_visible) return 0;
 			SizeF a = MaxAnnoSize(g);
 			return (int)Math.Ceiling((isVertical ? a.Height : a.Width) / 2);
 		}
@@ -343,7 +352,7 @@ namespace C1.Win.C1Chart
 		/// <summary>Draws the axis line, ticks, annotations and title at the side of plot the axis stands on.</summary>
 		internal void Draw(Graphics g, Rectangle plot)
 		{
-			if (!Shows) return;
+			if (!m_visible) return;
 			bool far = FarSide, vert = isVertical;
 			int sign = far ? -1 : 1;
 			int basePos = vert ? (far ? plot.Right : plot.Left) : (far ? plot.Top : plot.Bottom);

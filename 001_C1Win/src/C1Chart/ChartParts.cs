@@ -72,7 +72,7 @@ namespace C1.Win.C1Chart
 			foreach (ChartAxis a in AllAxes)
 			{
 				int e = a.Extent(g);
-				bool far = a.isVertical ? a.Compass == CompassEnum.East : a.Compass == CompassEnum.North;
+				bool far = a.FarSide;
 				if (a.isVertical) { if (far) right = Math.Max(right, e); else left = Math.Max(left, e); vOver = Math.Max(vOver, a.Overhang(g)); }
 				else { if (far) top = Math.Max(top, e); else bottom = Math.Max(bottom, e); hOver = Math.Max(hOver, a.Overhang(g)); }
 			}
@@ -157,6 +157,7 @@ namespace C1.Win.C1Chart
 		public override void AutoPosition(Graphics g, Rectangle r)
 		{
 			CollectEntries();
+			if (!Shown) { m_entries.Clear(); return; }
 			Font f = m_ChartStyle.Font;
 			int lineH = (int)Math.Ceiling(f.GetHeight(g)) + Pad;
 			int titleH = m_text.Length > 0 ? (int)Math.Ceiling(g.MeasureString(m_text, f).Height) + Pad : 0;

@@ -122,15 +122,13 @@ namespace C1.Win.C1ChartBase
 			set { BorderSpec b = Spec; Set((BorderStyleEnum)b.Style, b.Color, Math.Max(value, 0)); }
 		}
 
-		/// <summary>A border with no colour of its own (Empty) takes the style's fore colour.</summary>
-		internal void UpdateTransparentColor()
-		{
-			if (m_owner.utilStyle().HasAttribute(StyleAttributesEnum.Border) && Spec.Color.IsEmpty)
-				Color = m_owner.ForeColor;
-		}
-
-		/// <summary>The border reads its values from the style each time, so a new style needs only the colour rule.</summary>
-		internal void refreshBorderInternals() { UpdateTransparentColor(); }
+		/// <summary>
+		/// A transparent border colour is derived from the style's colours when the border is drawn
+		/// (C1.Util.Styles.Style.RenderBorder), and the border reads its values from the style each
+		/// time, so there is nothing kept here to bring up to date.
+		/// </summary>
+		internal void UpdateTransparentColor() { }
+		internal void refreshBorderInternals() { }
 
 		public override string ToString() { return BorderStyle + "," + Color.Name + "," + Thickness; }
 	}
@@ -254,8 +252,10 @@ namespace C1.Win.C1ChartBase
 			bool horz = m_compass == CompassEnum.North || m_compass == CompassEnum.South;
 			m_size = m_sizeDefault;
 			if (m_size.Width < 0 || m_size.Height < 0)
-				m_size = GetContentSize(g, new Size(horz ? 0 : 0, 0));
-			if (horz && m_size.Width > r.Width) m_size = GetContentSize(g, new Size(r.Width, 0));
+			{
+				m_size = GetContentSize(g, Size.Empty);
+				if (horz && m_size.Width > r.Width) m_size = GetContentSize(g, new Size(r.Width, 0));
+			}
 			if (m_locationDefault.X >= 0 && m_locationDefault.Y >= 0) { m_location = m_locationDefault; return; }
 			switch (m_compass)
 			{

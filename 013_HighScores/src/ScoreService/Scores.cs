@@ -19,7 +19,7 @@ namespace HighScores.ScoreService
         
         public Scores() {
             // The URL setting of the program's config file, else the default endpoint.
-            string urlSetting = System.Configuration.ConfigurationSettings.AppSettings["HighScores.ScoreService.Scores"];
+            string urlSetting = System.Configuration.ConfigurationManager.AppSettings["HighScores.ScoreService.Scores"];
             this.Url = urlSetting != null ? urlSetting : "http://scoreserver.example/snakescores/default.asmx";
         }
         

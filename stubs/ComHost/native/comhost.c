@@ -19,14 +19,15 @@
 #define SLOTS 64
 typedef intptr_t P;
 typedef P (*slot_fn)(P, P, P, P, P, P);
-static slot_fn table[SLOTS];
-static volatile int ready;
+/* slot 0 is nonzero while the host's table is filled; the host clears it when its domain goes
+ * away, after which calls fail with E_FAIL (finalizers at unload) until a new domain fills it. */
+static volatile slot_fn table[SLOTS];
 static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
 
 static void load(void)
 {
     pthread_mutex_lock(&lock);
-    if (!ready) {
+    if (!table[0]) {
         MonoDomain *domain = mono_domain_get();
         MonoAssemblyName *name = mono_assembly_name_new("ComHost");
         MonoAssembly *assembly = mono_assembly_loaded(name);
@@ -39,21 +40,21 @@ static void load(void)
             strcpy(slash ? slash + 1 : path, "ComHost.dll");
             assembly = mono_domain_assembly_open(domain, path);
         }
-        MonoClass *bridge = mono_class_from_name(mono_assembly_get_image(assembly), "ComHost", "Bridge");
-        MonoMethod *fill = mono_class_get_method_from_name(bridge, "Fill", 2);
-        void *t = table;
+        MonoClass *bridge = assembly ? mono_class_from_name(mono_assembly_get_image(assembly), "ComHost", "Bridge") : NULL;
+        MonoMethod *fill = bridge ? mono_class_get_method_from_name(bridge, "Fill", 2) : NULL;
+        void *t = (void *)table;
         int n = SLOTS;
         void *args[2] = { &t, &n };
-        mono_runtime_invoke(fill, NULL, args, NULL);
-        ready = 1;
+        if (fill) mono_runtime_invoke(fill, NULL, args, NULL);
     }
     pthread_mutex_unlock(&lock);
 }
 
 static P call(int slot, P a, P b, P c, P d, P e, P f)
 {
-    if (!ready) load();
-    return table[slot](a, b, c, d, e, f);
+    if (!table[0]) load();
+    slot_fn fn = table[0] ? table[slot] : NULL;
+    return fn ? fn(a, b, c, d, e, f) : (P)(int)0x80004005;
 }
 
 #define A(x) ((P)(x))
@@ -83,3 +84,6 @@ P GetCapture(void) { return call(21, 0, 0, 0, 0, 0, 0); }
 P SetFocus(P hwnd) { return call(22, hwnd, 0, 0, 0, 0, 0); }
 int MoveWindow(P hwnd, int x, int y, int width, int height, int repaint) { return call(23, hwnd, A(x), A(y), A(width), A(height), A(repaint)); }
 int DestroyWindow(P hwnd) { return call(24, hwnd, 0, 0, 0, 0, 0); }
+
+/* the slot table for native/doclist.c */
+P comhost_call(int slot, P a, P b, P c, P d, P e, P f) { return call(slot, a, b, c, d, e, f); }

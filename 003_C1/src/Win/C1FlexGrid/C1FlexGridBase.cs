@@ -2643,7 +2643,7 @@ namespace C1.Win.C1FlexGrid
 				// Fixed rows are excluded from the clip so the scrollable rows drawn afterwards
 				// cannot paint over them. The excluded area runs from the origin to the
 				// bottom-right of the last fixed row.
-				int lastCol = RightCol < 0 ? rowFixed-1 : RightCol;
+				int lastCol = RightCol < 0 ? Cols.Count-1 : RightCol;
 				rc = GetCellRectDisplay(rowFixed-1, lastCol);
 				rc.Width = rc.Right-1;
 				rc.Height = rc.Bottom;

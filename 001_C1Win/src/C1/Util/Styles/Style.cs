@@ -276,7 +276,8 @@ namespace C1.Util.Styles
 					break;
 				default:
 					bool raised = b.Style == BorderStyleEnum.Raised || b.Style == BorderStyleEnum.RaisedBevel || b.Style == BorderStyleEnum.Fillet;
-					Color lt = ControlLight(b.Color), dk = ControlDark(b.Color);
+					Color bc = b.Color.A != 0 ? b.Color : BackColor.A != 0 ? BackColor : SystemColors.Control;
+					Color lt = ControlLight(bc), dk = ControlDark(bc);
 					Color tl = raised ? lt : dk, br = raised ? dk : lt;
 					int n = (b.Style == BorderStyleEnum.Groove || b.Style == BorderStyleEnum.Fillet) ? w / 2 : w;
 					for (int i = 0; i < w; i++)

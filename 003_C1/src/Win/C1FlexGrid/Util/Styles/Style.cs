@@ -115,15 +115,22 @@ namespace C1.Win.C1FlexGrid.Util.Styles
 		public void SetAttributeIfNeeded(string name, object value)
 		{
 			object inherited = _parent != null ? _parent.GetAttribute(name) : Defaults[name];
-			if (value == null || value.Equals(inherited))
+			if (value == null || Same(value, inherited))
 			{
 				if (!_atts.ContainsKey(name)) return;
 				_atts.Remove(name);
 				_context.OnChanged();
 				return;
 			}
-			if (value.Equals(_atts[name])) return;
+			if (Same(value, _atts[name])) return;
 			SetAttribute(name, value);
+		}
+		// equal values; colours are held as brushes, equal by their colour
+		static bool Same(object a, object b)
+		{
+			if (a is SolidBrush && b is SolidBrush)
+				return ((SolidBrush)a).Color == ((SolidBrush)b).Color;
+			return a.Equals(b);
 		}
 		public bool HasAttribute(string name)
 		{
