@@ -11,7 +11,7 @@ namespace Selmelin.ViaXML2 {
 		private VxHttpHeaders headers = null;
 		
 		public VxHttpResponse() : 
-				base("ViaXML2.VXHttpRequest") {
+				base("ViaXML2.VXHttpResponse") {
 		}
 		
 		public VxHttpResponse(IntPtr handle) : 

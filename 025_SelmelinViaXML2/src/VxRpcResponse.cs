@@ -17,7 +17,7 @@ namespace Selmelin.ViaXML2
         /// normally come through the handle constructor, from VxRpcClient.Response.
         /// </summary>
         public VxRpcResponse() : 
-            base("ViaXML2.VXRpcRequest")
+            base("ViaXML2.VXRpcResponse")
         {
         }
 

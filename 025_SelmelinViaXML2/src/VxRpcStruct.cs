@@ -61,12 +61,9 @@ namespace Selmelin.ViaXML2 {
 				return (object []) Invoke("Items", InvokeFlags.InvokeMethod | InvokeFlags.GetProperty);
 			}
 		}
-		/// <summary>
-		/// Reads the same COM property as Items.
-		/// </summary>
 		public object [] Keys {
 			get {
-				return (object []) Invoke("Items", InvokeFlags.InvokeMethod | InvokeFlags.GetProperty);
+				return (object []) Invoke("Keys", InvokeFlags.InvokeMethod | InvokeFlags.GetProperty);
 			}
 		}
 		public string TypeName {

@@ -73,6 +73,7 @@ namespace ComHost
         // the window that holds the keyboard focus
         static IntPtr GetFocus(IntPtr a, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
+            Console.Error.WriteLine("DBG GetFocus forms=" + Application.OpenForms.Count);
             foreach (Form form in Application.OpenForms)
             {
                 Control focused = Focused(form);

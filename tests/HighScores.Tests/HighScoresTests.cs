@@ -47,6 +47,7 @@ namespace HighScores.Tests
         public void GetScoresReturnsTheTopTenOnly()
         {
             Scores s = new Scores();
+            System.Console.WriteLine("DBGURL " + s.Url + " " + System.Configuration.ConfigurationManager.AppSettings.Count + " " + System.AppDomain.CurrentDomain.SetupInformation.ConfigurationFile);
             for (int i = 1; i <= 12; i++) s.SetScore("F", "L", "P" + i, i * 10, "d");
 
             Assert.Equal(Enumerable.Range(3, 10).Reverse().Select(i => "P" + i + " " + i * 10 + " d"),
