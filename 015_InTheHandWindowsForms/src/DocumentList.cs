@@ -456,13 +456,14 @@ namespace InTheHand.Windows.Forms
 		#region Overriden Methods
 		/// <summary>
 		/// The native list is created here rather than in the constructor because it needs a
-		/// parent: the control takes focus so that GetFocus returns the handle to reparent the
-		/// message window under. Creation happens only once across parent changes.
+		/// parent: the message window is reparented under this control's own handle (a control
+		/// of a form not yet shown cannot take focus, so GetFocus would not return it). Creation
+		/// happens only once across parent changes.
 		/// </summary>
 		protected override void OnParentChanged(EventArgs e)
 		{
 			this.Focus();
-			parenthwnd = GetFocus();
+			parenthwnd = this.Handle;
 			SetParent(msgWindow.Hwnd, parenthwnd);
 			if (doclisthWnd == IntPtr.Zero)
 			{
@@ -477,6 +478,8 @@ namespace InTheHand.Windows.Forms
 			msgWindow.doclisthWnd = doclisthWnd;
 
 			m_active = true;
+			// a folder set before the list existed went to no window: hand it over now
+			if (m_folder != "All Folders") this.Folder = m_folder;
 
 			if (this.Visible)
 			{

@@ -88,7 +88,7 @@ namespace InTheHand.Notepad
 				string file;
 
 
-				file = "\\My Documents\\Text File" + count.ToString() + ".txt";
+				file = DevicePath.Map("\\My Documents\\Text File" + count.ToString() + ".txt");
 					
 				if (!System.IO.File.Exists(file))
 				{ 

@@ -1,5 +1,5 @@
 // Stands in for the device's document list (doclist.dll!DocList_Create) and the coredll window calls
-// of 015 (GetFocus, SetWindowPos, SetWindowLong, SetParent, DestroyWindow), behind native/doclist.c.
+// of 015 (SetWindowPos, SetWindowLong, SetParent, DestroyWindow), behind native/doclist.c.
 // A window is a Windows Forms control: a control's own handle, or for a MessageWindow's number a
 // panel made the first time a call places it. The list is a ListView of the files under
 // DEVICE_ROOT/My Documents (the device's "\My Documents") that match its filter; it answers the
@@ -29,10 +29,10 @@ namespace ComHost
         /// <summary>Files beamed and not yet received: the infrared link between lists of this process.</summary>
         public static readonly Queue<KeyValuePair<string, byte[]>> Infrared = new Queue<KeyValuePair<string, byte[]>>();
 
-        /// <summary>Called by Bridge.Fill: writes slots 40-44 into the native table.</summary>
+        /// <summary>Called by Bridge.Fill: writes slots 40-43 into the native table.</summary>
         internal static void Fill(IntPtr table)
         {
-            slots = new Slot[] { GetFocus, SetWindowPos, SetWindowLong, SetParent, Create };
+            slots = new Slot[] { SetWindowPos, SetWindowLong, SetParent, Create };
             for (int i = 0; i < slots.Length; i++)
             {
                 Slot inner = slots[i];
@@ -68,29 +68,6 @@ namespace ComHost
         {
             foreach (var host in hosts) if (host.Value == c) return host.Key;
             return c.Handle;
-        }
-
-        // the window that holds the keyboard focus
-        static IntPtr GetFocus(IntPtr a, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
-        {
-            Console.Error.WriteLine("DBG GetFocus forms=" + Application.OpenForms.Count);
-            foreach (Form form in Application.OpenForms)
-            {
-                Control focused = Focused(form);
-                if (focused != null) return HandleOf(focused);
-            }
-            return IntPtr.Zero;
-        }
-
-        static Control Focused(Control c)
-        {
-            if (c.Focused) return c;
-            foreach (Control child in c.Controls)
-            {
-                Control found = Focused(child);
-                if (found != null) return found;
-            }
-            return null;
         }
 
         const int SWP_NOSIZE = 1, SWP_NOMOVE = 2, SWP_NOZORDER = 4, SWP_SHOWWINDOW = 0x40, SWP_HIDEWINDOW = 0x80;
