@@ -3,6 +3,7 @@
 // Variant, an object handle a counted Ref. Strings come in as UTF-8 and go out as UTF-16.
 using System;
 using System.Collections;
+using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Text;
 using System.Windows.Forms;
@@ -338,7 +339,12 @@ namespace ComHost
                 Control found = Captured(form);
                 if (found != null) return found.Handle;
             }
-            return IntPtr.Zero;
+            // a control on no form yet (ComControl's constructor sets ProgID): the window that holds
+            // the pointer grab, which Mono's X11 driver keeps in XplatUIX11.Grab
+            const BindingFlags any = BindingFlags.Static | BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic;
+            Type x11 = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUIX11");
+            object grab = x11 == null ? null : x11.GetField("Grab", any).GetValue(null);
+            return grab == null ? IntPtr.Zero : (IntPtr)grab.GetType().GetField("Hwnd", any).GetValue(grab);
         }
 
         static Control Captured(Control c)

@@ -59,14 +59,15 @@ namespace ComHost
         {
             if (h == IntPtr.Zero) return null;
             Control c = Control.FromHandle(h);
-            if (c == null && !hosts.TryGetValue(h, out c))
-                hosts[h] = c = new Panel { Visible = false };   // a MessageWindow: hidden until shown
+            lock (hosts)
+                if (c == null && !hosts.TryGetValue(h, out c))
+                    hosts[h] = c = new Panel { Visible = false };   // a MessageWindow: hidden until shown
             return c;
         }
 
         static IntPtr HandleOf(Control c)
         {
-            foreach (var host in hosts) if (host.Value == c) return host.Key;
+            lock (hosts) foreach (var host in hosts) if (host.Value == c) return host.Key;
             return c.Handle;
         }
 
@@ -114,7 +115,7 @@ namespace ComHost
         static IntPtr Create(IntPtr block, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
             DocListWindow list = new DocListWindow(block);
-            hosts[list.Hwnd] = list.List;
+            lock (hosts) hosts[list.Hwnd] = list.List;
             Control parent = Window(list.Parent);
             if (parent != null)
             {
@@ -128,10 +129,15 @@ namespace ComHost
         internal static IntPtr Destroy(IntPtr hwnd)
         {
             Control c;
-            if (!hosts.TryGetValue(hwnd, out c)) return IntPtr.Zero;
-            hosts.Remove(hwnd);
-            c.Dispose();
+            lock (hosts)
+            {
+                if (!hosts.TryGetValue(hwnd, out c)) return IntPtr.Zero;
+                hosts.Remove(hwnd);
+            }
             if (c.Tag is DocListWindow) ((DocListWindow)c.Tag).Dispose();
+            // a finalizer may call: the control goes on its own thread
+            if (c.IsHandleCreated && c.InvokeRequired) c.BeginInvoke((Action)c.Dispose);
+            else c.Dispose();
             return (IntPtr)1;
         }
     }

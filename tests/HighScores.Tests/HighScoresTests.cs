@@ -17,13 +17,6 @@ namespace HighScores.Tests
     {
         readonly Servers servers = new Servers();
 
-        // Mono's test host opens the settings of the first assembly that asks; ask here first, so that the
-        // proxy finds the URL setting in this test's config file.
-        static HighScoresTests()
-        {
-            System.Configuration.ConfigurationManager.AppSettings.Get(0);
-        }
-
         public void Dispose() { servers.Dispose(); }
 
         static string Line(DataRow r) { return r[1] + " " + r[2] + " " + r[3]; }
@@ -47,7 +40,6 @@ namespace HighScores.Tests
         public void GetScoresReturnsTheTopTenOnly()
         {
             Scores s = new Scores();
-            System.Console.WriteLine("DBGURL " + s.Url + " " + System.Configuration.ConfigurationManager.AppSettings.Count + " " + System.AppDomain.CurrentDomain.SetupInformation.ConfigurationFile);
             for (int i = 1; i <= 12; i++) s.SetScore("F", "L", "P" + i, i * 10, "d");
 
             Assert.Equal(Enumerable.Range(3, 10).Reverse().Select(i => "P" + i + " " + i * 10 + " d"),

@@ -858,12 +858,9 @@ namespace C1.Win.C1Chart
         /// <param name="Filename">File to load from</param>
         public void LoadDataFromFile(string Filename)
         {
-            // The stream is opened and closed outside any try block, so an exception during
-            // Deserialize leaves the file handle open until it is collected.
-            FileStream fs = File.Open(Filename, FileMode.Open);
-            C1.Win.C1ChartBase.Serializer x = new C1.Win.C1ChartBase.Serializer();
-            ChartDataSerializer cds = (ChartDataSerializer)x.Deserialize(fs, typeof(ChartDataSerializer));
-            fs.Close();
+            ChartDataSerializer cds;
+            using (FileStream fs = File.Open(Filename, FileMode.Open))
+                cds = (ChartDataSerializer)new C1.Win.C1ChartBase.Serializer().Deserialize(fs, typeof(ChartDataSerializer));
 
             // The existing series are cleared only after deserialization succeeds, so a file that
             // cannot be read leaves the current data untouched.
@@ -1146,11 +1143,11 @@ namespace C1.Win.C1Chart
 
             cds.m_label = m_seriesName;
             cds.m_fitType = m_fitType;
-            cds.m_lstyle = m_lineStyle;
-            // The loaded styles are given the series as their notify target; this throws
-            // NullReferenceException when the file holds no LineStyle or SymbolStyle.
+            // The loaded styles are given the series as their notify target; a file without
+            // them leaves the series' own styles.
+            if (m_lineStyle != null) cds.m_lstyle = m_lineStyle;
             cds.m_lstyle.m_notify = cds;
-            cds.m_sstyle = m_symStyle;
+            if (m_symStyle != null) cds.m_sstyle = m_symStyle;
             cds.m_sstyle.m_notify = cds;
             cds.m_offset = m_offset;
             cds.m_seriesDisplay = m_seriesDisplay;

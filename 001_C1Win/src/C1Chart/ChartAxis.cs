@@ -83,8 +83,8 @@ namespace C1.Win.C1Chart
 		public bool IsLogarithmic { get { return m_isLog; } set { m_isLog = value; NotifyChanges(); } }
 
 		internal bool _isAxisX { get { return m_id == AxisIdEnum.X; } }
-		/// <summary>Only cartesian charts are drawn here; polar and radar axes are circular.</summary>
-		internal bool _isCircular { get { return false; } }
+		/// <summary>Polar and radar charts draw their axes around a circle.</summary>
+		internal bool _isCircular { get { return m_area != null && m_area.Chart != null && PlotCache.IsCircular(m_area.Chart); } }
 		internal bool _isCartesian { get { return !_isCircular; } }
 		internal bool isVertical { get { return _isAxisX == (m_area != null && m_area.Inverted); } }
 		/// <summary>
@@ -122,6 +122,7 @@ namespace C1.Win.C1Chart
 				else cd.getDataExtremes(ref xx, ref xn, ref yx, ref yn);
 				double hi = _isAxisX ? xx : yx, lo = _isAxisX ? xn : yn;
 				if (cd.IsHole(hi) || cd.IsHole(lo) || hi < lo) continue;
+				PlotCache.AdjustRange(chart.ChartGroups[gi], _isAxisX, m_isLog, ref lo, ref hi);
 				min = Math.Min(min, lo); max = Math.Max(max, hi);
 			}
 			if (min <= max) return true;

@@ -69,7 +69,7 @@ namespace C1.Win.C1Chart
 			Rectangle inner = m_ChartStyle.GetInnermostRect(Bounds);
 			inner = Rectangle.FromLTRB(inner.Left + m_margins.Left, inner.Top + m_margins.Top, inner.Right - m_margins.Right, inner.Bottom - m_margins.Bottom);
 			int left = 0, right = 0, top = 0, bottom = 0, hOver = 0, vOver = 0;
-			foreach (ChartAxis a in AllAxes)
+			foreach (ChartAxis a in PlotCache.IsCartesian(m_chart) ? AllAxes : new ChartAxis[0])
 			{
 				int e = a.Extent(g);
 				bool far = a.FarSide;
@@ -95,7 +95,10 @@ namespace C1.Win.C1Chart
 			baseChartStyle ps = _plotarea.Style;
 			if (_plotarea.Visible && ps.Opaque)
 				using (Brush b = ps.utilStyle().CreateBackBrush(plot)) g.FillRectangle(b, plot);
-			foreach (ChartAxis a in AllAxes) if (a.Visible) a.DrawGrid(g, plot);
+			plot = PlotCache.DrawBackWalls(g, m_chart, plot);
+			bool cart = PlotCache.IsCartesian(m_chart);
+			if (!cart) PlotCache.DrawCircularGrid(g, this, plot);
+			else foreach (ChartAxis a in AllAxes) if (a.Visible) a.DrawGrid(g, plot);
 			for (int i = 0; i < m_chart.ChartGroups.Count; i++)
 			{
 				ChartGroup cg = m_chart.ChartGroups[i];
@@ -105,7 +108,7 @@ namespace C1.Win.C1Chart
 			}
 			if (_plotarea.Visible && ps.Border.BorderStyle != C1.Win.C1ChartBase.BorderStyleEnum.None)
 				ps.utilStyle().RenderBorder(g, plot);
-			foreach (ChartAxis a in AllAxes) a.Draw(g, plot);
+			if (cart) foreach (ChartAxis a in AllAxes) a.Draw(g, plot);
 		}
 	}
 

@@ -316,8 +316,8 @@ namespace C1.Win.C1ChartBase
 
 		public static double[] StringToDoubleArray(string s, char sep)
 		{
-			if (s == null) return null;
-			if (s.Length == 0) return new double[0];
+			// an empty text is no array, as a missing array is written as none
+			if (string.IsNullOrEmpty(s)) return null;
 			string[] parts = s.Split(sep);
 			double[] da = new double[parts.Length];
 			for (int i = 0; i < parts.Length; i++) da[i] = double.Parse(parts[i], CultureInfo.InvariantCulture);
@@ -391,26 +391,5 @@ namespace C1.Win.C1ChartBase
 		public static void FillPolygon(Graphics g, Brush b, PointF[] pts) { if (pts != null && pts.Length > 2) g.FillPolygon(b, pts); }
 	}
 
-	/// <summary>XML serialization of the chart's objects.</summary>
-	public class Serializer
-	{
-		public Formatting Formatting = Formatting.None;
-		public int Indentation = 2;
-
-		/// <summary>Writes o to s; the writer is handed back for the caller to close.</summary>
-		public void Serialize(Stream s, object o, XmlSerializerNamespaces ns, out XmlTextWriter w)
-		{
-			w = new XmlTextWriter(s, Encoding.UTF8);
-			w.Formatting = Formatting;
-			w.Indentation = Indentation;
-			new XmlSerializer(o.GetType()).Serialize(w, o, ns);
-			w.Flush();
-		}
-
-		public object Deserialize(Stream s, Type t)
-		{
-			return new XmlSerializer(t).Deserialize(s);
-		}
-	}
 	#endregion
 }

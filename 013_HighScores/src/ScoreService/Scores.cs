@@ -17,9 +17,12 @@ namespace HighScores.ScoreService
     [System.ComponentModel.DesignerCategoryAttribute("code")]
     public class Scores : System.Web.Services.Protocols.SoapHttpClientProtocol {
         
+        // The URL setting of the program's config file, read before the first proxy is made: under Mono the
+        // web services base class switches the process to the web configuration, which hides it.
+        static readonly string urlSetting = System.Configuration.ConfigurationManager.AppSettings["HighScores.ScoreService.Scores"];
+
         public Scores() {
-            // The URL setting of the program's config file, else the default endpoint.
-            string urlSetting = System.Configuration.ConfigurationManager.AppSettings["HighScores.ScoreService.Scores"];
+            // The URL setting, else the default endpoint.
             this.Url = urlSetting != null ? urlSetting : "http://scoreserver.example/snakescores/default.asmx";
         }
         

@@ -126,7 +126,7 @@ namespace ComHost.Servers
                 marker = media == null ? 0 : media.Markers.Count(m => m.Key <= position);
                 elapsed.Restart();
                 if (PlayState != Playing) elapsed.Reset();
-                Events.Fire(this, "PositionChange", old, position);
+                ComEvents.Fire(this, "PositionChange", old, position);
                 Invalidate();
             }
         }
@@ -204,7 +204,7 @@ namespace ComHost.Servers
                 SetOpenState(NsClosed);
                 ErrorCode = FileNotFound;
                 ErrorDescription = "Cannot open the file " + path + ": it does not exist.";
-                if (SendErrorEvents) Events.Fire(this, "Error");
+                if (SendErrorEvents) ComEvents.Fire(this, "Error");
                 return false;
             }
             media = Read(path);
@@ -215,7 +215,7 @@ namespace ComHost.Servers
             marker = 0;
             SetOpenState(NsOpen);
             SetPlayState(Stopped);
-            Events.Fire(this, "ReadyStateChange", ReadyState);
+            ComEvents.Fire(this, "ReadyStateChange", ReadyState);
             return true;
         }
 
@@ -357,11 +357,11 @@ namespace ComHost.Servers
             if (PlayState != Playing) return;
             double now = CurrentPosition;
             for (; marker < MarkerCount && media.Markers[marker].Key <= now; marker++)
-                Events.Fire(this, "MarkerHit", marker + 1);
+                ComEvents.Fire(this, "MarkerHit", marker + 1);
             if (IsDurationValid && now >= media.Duration)
             {
                 Halt(Stopped);
-                Events.Fire(this, "EndOfStream", 0);
+                ComEvents.Fire(this, "EndOfStream", 0);
                 if (entry + 1 < entries.Count) Step(entry + 1);
                 else if (PlayCount == 0 || --playsLeft > 0)
                 {
@@ -377,7 +377,7 @@ namespace ComHost.Servers
         {
             int old = PlayState;
             PlayState = state;
-            if (old != state && SendPlayStateChangeEvents) Events.Fire(this, "PlayStateChange", old, state);
+            if (old != state && SendPlayStateChangeEvents) ComEvents.Fire(this, "PlayStateChange", old, state);
             Invalidate();
         }
 
@@ -385,7 +385,7 @@ namespace ComHost.Servers
         {
             int old = OpenState;
             OpenState = state;
-            if (old != state && SendOpenStateChangeEvents) Events.Fire(this, "OpenStateChange", old, state);
+            if (old != state && SendOpenStateChangeEvents) ComEvents.Fire(this, "OpenStateChange", old, state);
         }
 
         protected override void OnPaint(PaintEventArgs e)

@@ -3333,7 +3333,7 @@ namespace C1.Win.C1FlexGrid
 					string str = GetDataDisplay(r, c, out img, out chk);
 					// Cells with no text and no image do not affect the width. A column made up
 					// only of such cells keeps its current width.
-					if (img != null || str.Length > 0)
+					if (img != null || (str != null && str.Length > 0))
 					{
 						C1.Win.C1FlexGrid.Util.Styles.Style s = GetStyleDisplay(r, c);
 						// The tree width is added so outline columns leave room for the indent and
@@ -3481,6 +3481,7 @@ namespace C1.Win.C1FlexGrid
 			// mouse and keyboard handlers.
 			_control = e.Control;
 			_shift = e.Shift;
+			base.OnKeyUp(e);
 		}
 		protected override void OnKeyDown(KeyEventArgs e)
 		{

@@ -12,7 +12,7 @@ namespace C1.Win.C1FlexGrid
 	/// the selection and the styles. Tells its views of every change through OnGridChanged; one
 	/// model may back several grids (DataSource).
 	/// </summary>
-	public class GridModel
+	public partial class GridModel
 	{
 		// what one cell holds
 		internal class Cell
@@ -106,6 +106,9 @@ namespace C1.Win.C1FlexGrid
 
 		internal object GetData(int row, int col)
 		{
+			object bound;
+			if (_dataSource != null && _dataSource.GetValue(row, col, out bound))
+				return bound;
 			Cell cell = GetCell(row, col, false);
 			return cell == null ? null : cell.Data;
 		}
@@ -132,6 +135,12 @@ namespace C1.Win.C1FlexGrid
 					}
 					data = v;
 				}
+			}
+			if (_dataSource != null && _dataSource.IsBound(row, col))
+			{
+				bool done = _dataSource.SetValue(row, col, data);
+				Changed(row, col, cell);
+				return done;
 			}
 			cell.Data = data;
 			Changed(row, col, cell);
@@ -245,7 +254,7 @@ namespace C1.Win.C1FlexGrid
 		{
 			if (_selHandler.SelectionMode == SelectionModeEnum.ListBox)
 				return row >= 0 && row < _rows.Count && _rows[row].Selected;
-			return _selHandler._range.Contains(row, col);
+			return _selHandler.GetRange().Contains(row, col);
 		}
 		/// <summary>The cell's rectangle in the content (not scrolled).</summary>
 		internal Rectangle GetCellRect(int row, int col)
@@ -271,21 +280,70 @@ namespace C1.Win.C1FlexGrid
 			}
 			Notify(GridChangedTypeEnum.RepaintGrid, -1, -1, -1, -1);
 		}
+		/// <summary>
+		/// Sorts the rows of a range by its columns, the left one first: each in the order given,
+		/// or with UseColSort in the column's own Sort (a column sorted None is no key).
+		/// </summary>
 		internal void Sort(SortFlags order, CellRange rg)
 		{
-			throw new NotImplementedException("Sorting is not written yet.");
+			rg = Bound(rg);
+			ArrayList keys = new ArrayList();
+			for (int c = rg.c1; c <= rg.c2; c++)
+			{
+				SortFlags f = (order & SortFlags.UseColSort) != 0 ? _cols[c].Sort : order;
+				if ((f & (SortFlags.Ascending | SortFlags.Descending)) != 0)
+					keys.Add(new object[] { _cols[c], f });
+			}
+			if (keys.Count > 0)
+				Sort(rg.r1, rg.r2 - rg.r1 + 1, new RowComparer(keys));
 		}
+		/// <summary>
+		/// Sorts count rows from index with a comparer of Row objects (Row.Index still gives each
+		/// row's place before the sort); rows it finds equal keep their order.
+		/// </summary>
 		internal void Sort(int index, int count, IComparer compare)
 		{
-			throw new NotImplementedException("Sorting is not written yet.");
+			if (count < 2 || index < 0 || index + count > _rows.Count) return;
+			Row[] rows = new Row[count];
+			_rows._items.CopyTo(index, rows, 0, count);
+			_rows.Update();
+			Array.Sort(rows, new StableComparer(compare));
+			for (int i = 0; i < count; i++)
+				_rows._items[index + i] = rows[i];
+			_rows.OnChanged(GridChangedTypeEnum.RowMoved);
 		}
-		internal int FindRow(string strFind, int rowStart, int col, bool caseSensitive, bool fullMatch, bool wrap)
+		class StableComparer : IComparer
 		{
-			throw new NotImplementedException("Searching is not written yet.");
+			IComparer _cmp;
+			internal StableComparer(IComparer cmp) { _cmp = cmp; }
+			public int Compare(object x, object y)
+			{
+				int r = _cmp.Compare(x, y);
+				return r != 0 ? r : ((Row)x)._index - ((Row)y)._index;
+			}
 		}
-		internal int FindRow(object objFind, int rowStart, int col, bool wrap)
+		// compares rows by the values of key columns; values of no common order by their text
+		class RowComparer : IComparer
 		{
-			throw new NotImplementedException("Searching is not written yet.");
+			ArrayList _keys;
+			internal RowComparer(ArrayList keys) { _keys = keys; }
+			public int Compare(object x, object y)
+			{
+				foreach (object[] key in _keys)
+				{
+					Cell a = (Cell)((Row)x)._cells[key[0]], b = (Cell)((Row)y)._cells[key[0]];
+					object va = a == null ? null : a.Data, vb = b == null ? null : b.Data;
+					SortFlags f = (SortFlags)key[1];
+					int r = Types.Compare(va, vb);
+					if (r == -2)
+						r = string.Compare(va.ToString(), vb.ToString(), (f & SortFlags.IgnoreCase) != 0);
+					else if (va is string && vb is string && (f & SortFlags.IgnoreCase) != 0)
+						r = string.Compare((string)va, (string)vb, true);
+					if (r != 0)
+						return (f & SortFlags.Descending) != 0 ? -r : r;
+				}
+				return 0;
+			}
 		}
 		#endregion
 
@@ -412,11 +470,21 @@ namespace C1.Win.C1FlexGrid
 			if (value == null)
 			{
 				if (_dataSource == null) return;
+				_dataSource.Detach();
 				_dataSource = null;
 				Notify(GridChangedTypeEnum.LayoutChanged, -1, -1, -1, -1);
 				return;
 			}
-			throw new NotImplementedException("Data binding is not written yet.");
+			if (value is C1FlexGridBase || value is GridModel)
+			{
+				grid.DataSource = value;
+				return;
+			}
+			GridDataSource ds = new GridDataSource(this, grid, value, _dataMember);
+			if (_dataSource != null) _dataSource.Detach();
+			_dataSource = ds;
+			ds.Load(true);
+			if (grid != null) grid.OnDataRefresh(new System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.Reset, -1));
 		}
 		internal string GetDataMember()
 		{
@@ -436,22 +504,15 @@ namespace C1.Win.C1FlexGrid
 		#endregion
 
 		#region statistics and outline
-		internal double Aggregate(AggregateEnum function, CellRange rg, AggregateFlags flags)
-		{
-			throw new NotImplementedException("Aggregates are not written yet.");
-		}
-		internal void Subtotal(AggregateEnum function, int level, int groupFrom, int groupTo, int totalOn, string caption)
-		{
-			throw new NotImplementedException("Subtotals are not written yet.");
-		}
 		internal SubtotalPositionEnum SubtotalPosition
 		{
 			get { return _subtotalPosition; }
 			set { _subtotalPosition = value; }
 		}
+		/// <summary>The row at the far end of a node's children (the node's row when it has none).</summary>
 		internal int CheckNodeChildren(int row, int level)
 		{
-			throw new NotImplementedException("Outline nodes are not written yet.");
+			return _tree.LastChild(row, level);
 		}
 		#endregion
 	}

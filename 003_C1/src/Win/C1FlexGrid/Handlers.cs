@@ -34,9 +34,26 @@ namespace C1.Win.C1FlexGrid
 				_grid.Notify(GridChangedTypeEnum.RepaintGrid, -1, -1, -1, -1);
 			}
 		}
+		/// <summary>
+		/// The selected range: in the row modes (and list box) its rows across all columns, in the
+		/// column modes its columns down all rows.
+		/// </summary>
 		internal CellRange GetRange()
 		{
-			return _range;
+			CellRange rg = _range;
+			switch (_mode)
+			{
+				case SelectionModeEnum.Row:
+				case SelectionModeEnum.RowRange:
+				case SelectionModeEnum.ListBox:
+					if (rg.r1 >= 0) { rg.c1 = _grid._cols.Fixed; rg.c2 = _grid._cols.Count - 1; }
+					break;
+				case SelectionModeEnum.Column:
+				case SelectionModeEnum.ColumnRange:
+					if (rg.c1 >= 0) { rg.r1 = _grid._rows.Fixed; rg.r2 = _grid._rows.Count - 1; }
+					break;
+			}
+			return rg;
 		}
 		/// <summary>The cursor cell as a range.</summary>
 		internal CellRange GetCursor()
@@ -59,6 +76,11 @@ namespace C1.Win.C1FlexGrid
 			rg._grid = _grid;
 			rg.r1 = Bound(rg.r1, nr); rg.r2 = Bound(rg.r2, nr);
 			rg.c1 = Bound(rg.c1, nc); rg.c2 = Bound(rg.c2, nc);
+			// the modes of one cell, one row or one column keep the selection from growing
+			if (_mode == SelectionModeEnum.Cell || _mode == SelectionModeEnum.Row || _mode == SelectionModeEnum.ListBox)
+				rg.r2 = rg.r1;
+			if (_mode == SelectionModeEnum.Cell || _mode == SelectionModeEnum.Column)
+				rg.c2 = rg.c1;
 			if (rg.r1 != _range.r1 || rg.c1 != _range.c1 || rg.r2 != _range.r2 || rg.c2 != _range.c2)
 			{
 				_oldRange = _range;
@@ -84,9 +106,19 @@ namespace C1.Win.C1FlexGrid
 				_range.c1 = Math.Min(_range.c1, nc - 1); _range.c2 = Math.Min(_range.c2, nc - 1);
 			}
 		}
+		/// <summary>
+		/// List box selection: moves the cursor to (row, col) and sets the row's Selected. With no
+		/// selRows every other row is unselected first; with the rows given, theirs stay.
+		/// </summary>
 		internal void SelectList(C1FlexGridBase grid, int row, int col, bool select, RowCollection selRows)
 		{
-			throw new NotImplementedException("List box selection is not written yet.");
+			_selCancel = false;
+			Select(grid, new CellRange(_grid, row, col), true);
+			if (_selCancel || _range.r1 != row) return;
+			if (selRows == null)
+				foreach (Row r in _grid._rows._items)
+					if (r != _grid._rows[row]) r.Selected = false;
+			_grid._rows[row].Selected = select;
 		}
 	}
 
@@ -97,107 +129,6 @@ namespace C1.Win.C1FlexGrid
 		internal HitTestInfo(int x, int y, int row, int col)
 		{
 			X = x; Y = y; Row = row; Column = col;
-		}
-	}
-
-	/// <summary>
-	/// The grid's mouse handling: selection, resizing, dragging and sorting by mouse are not
-	/// written yet; a click only focuses the grid.
-	/// </summary>
-	internal class GridMouseHandler
-	{
-		C1FlexGridBase _grid;
-		internal GridMouseHandler(C1FlexGridBase grid)
-		{
-			_grid = grid;
-		}
-		internal HitTestInfo HitTest(int x, int y)
-		{
-			Point pt = _grid.GetCellAt(x, y, true);
-			return new HitTestInfo(x, y, pt.Y, pt.X);
-		}
-		internal void ResetMouse() { }
-		internal void CancelDragResize() { }
-		internal void HandleDown(MouseEventArgs e) { }
-		internal void HandleDoubleClick() { }
-		internal void HandleMove(MouseEventArgs e) { }
-		internal void HandleUp() { }
-	}
-
-	/// <summary>
-	/// The grid's keyboard handling and its settings; moving by keys and searching are not
-	/// written yet, so no key is handled.
-	/// </summary>
-	internal class GridKbdHandler
-	{
-		C1FlexGridBase _grid;
-		internal AutoSearchEnum AutoSearch = AutoSearchEnum.None;
-		internal double AutoSearchDelay = 1.0;
-		internal KeyActionEnum _actionEnter = KeyActionEnum.MoveDown, _actionTab = KeyActionEnum.None;
-
-		internal GridKbdHandler(C1FlexGridBase grid)
-		{
-			_grid = grid;
-		}
-		internal bool IsSearching() { return false; }
-		internal bool OnKeyDown(KeyEventArgs e) { return false; }
-		internal void OnKeyPress(KeyPressEventArgs e) { }
-	}
-
-	/// <summary>
-	/// The cell editor: which editor a cell takes and where its button goes. Opening the editors
-	/// is not written yet.
-	/// </summary>
-	internal class GridEditHandler
-	{
-		C1FlexGridBase _grid;
-		internal Control _editor;
-		internal int _row = -1, _col = -1;
-
-		internal GridEditHandler(C1FlexGridBase grid)
-		{
-			_grid = grid;
-		}
-		internal bool IsActive()
-		{
-			return _editor != null;
-		}
-		internal bool StartEditing(int row, int col, char key, bool force)
-		{
-			throw new NotImplementedException("Cell editors are not written yet.");
-		}
-		internal bool StartEditing(int row, int col, Point ptMouse, bool dblClick)
-		{
-			throw new NotImplementedException("Cell editors are not written yet.");
-		}
-		/// <summary>Ends editing; true when no editor is left open (none is).</summary>
-		internal bool FinishEditing(bool cancel)
-		{
-			return _editor == null;
-		}
-		internal void UpdatePosition()
-		{
-			if (_editor != null)
-				_editor.Bounds = _grid.GetCellRectEditor(_row, _col);
-		}
-		/// <summary>
-		/// The editor of a cell by the grid's ComboList: none for check boxes, "..." a button,
-		/// "|..." text with a button, other lists a drop-down, no list a text box.
-		/// </summary>
-		internal EditorTypeEnum GetEditorType(int row, int col)
-		{
-			string list = _grid.ComboList;
-			if (list == null)
-				return _grid._grid.ShowValueAsCheck(row, col) ? EditorTypeEnum.None : EditorTypeEnum.TextBox;
-			if (list == "...") return EditorTypeEnum.PopUp;
-			if (list == "|...") return EditorTypeEnum.PopEdit;
-			return EditorTypeEnum.DropDown;
-		}
-		/// <summary>The button at the right of a cell, as wide as a scroll bar (at most the cell).</summary>
-		internal Rectangle GetButtonRect(Rectangle rc)
-		{
-			int w = Math.Min(C1.Util.SystemInformation.VerticalScrollBarWidth, rc.Width);
-			return new Rectangle(rc.Right - w, rc.Y, w, rc.Height);
 		}
 	}
 }

@@ -20,8 +20,10 @@ namespace C1.Win.C1FlexGrid
 		}
 		internal int SizeDisplay
 		{
-			get { return _size < 0 ? _coll._defaultSize : _size; }
+			get { return _treeHidden ? 0 : _size < 0 ? _coll._defaultSize : _size; }
 		}
+		// a row under a collapsed outline node shows with no height
+		internal bool _treeHidden;
 		internal int Position
 		{
 			get { _coll.Update(); return _pos; }
@@ -268,20 +270,6 @@ namespace C1.Win.C1FlexGrid
 			get { return _sort; }
 			set { _sort = value; }
 		}
-	}
-
-	/// <summary>An outline node row.</summary>
-	public class Node
-	{
-		internal Row _row;
-		internal int _level;
-		internal Node(Row row, int level)
-		{
-			_row = row;
-			_level = level;
-		}
-		/// <summary>Outline level of the node.</summary>
-		public int Level { get { return _level; } }
 	}
 
 	public class RowCollection : RowColCollection
