@@ -16,7 +16,9 @@ static class Program
             Console.WriteLine("base64: " + stream.Base64Encode());
             int size = stream.Size;
             stream.Compress(VxCompressionConstants.Gzip);
-            Console.WriteLine("gzip:   {0} -> {1} bytes", size, stream.Size);
+            int packed = stream.Size;
+            stream.Decompress(VxCompressionConstants.Gzip);
+            Console.WriteLine("gzip:   {0} -> {1} -> {2} bytes: {3}", size, packed, stream.Size, stream.ReadText());
         }
         using (var person = new VxRpcStruct())
         {

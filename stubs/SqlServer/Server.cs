@@ -357,7 +357,7 @@ namespace SqlServerStandIn
                 }
                 catch (SqliteException e)
                 {
-                    throw new SqlError(102, e.Message.Replace(Environment.NewLine, " "));
+                    throw new SqlError(102, e.Message.Split('\n').Last().Trim());
                 }
             }
         }

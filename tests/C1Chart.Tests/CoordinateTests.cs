@@ -66,7 +66,7 @@ public class CoordinateTests
 		int x = 0, y = 0, x2 = 0, y2 = 0;
 		g.DataIndexToCoord(0, 1, ref x, ref y);   // (2, 30)
 		g.DataIndexToCoord(0, 2, ref x2, ref y2); // (3, 20)
-		Assert.True(y2 > y);  // X runs down the left
+		Assert.True(y2 < y);  // X runs up the left
 		Assert.True(x2 > x);  // reversed Y: less is to the right
 		double dx = 0, dy = 0;
 		g.CoordToDataCoord(x, y, ref dx, ref dy);

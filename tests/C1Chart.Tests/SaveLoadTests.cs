@@ -129,7 +129,7 @@ public class SaveLoadTests
 		c.LoadChartFromString(snapshot);
 
 		Assert.Equal(snapshot, c.SaveChartToString());
-		Assert.Equal(1, c.ChartLabels.LabelsCollection.Count);
+		Assert.Single(c.ChartLabels.LabelsCollection);
 		Assert.Equal(Color.Yellow.ToArgb(), c.ChartLabels[0].Style.BackColor.ToArgb());
 	}
 
@@ -152,7 +152,7 @@ public class SaveLoadTests
 			to.SeriesList.AddNewSeries();
 			to.LoadDataFromFile(file);
 
-			Assert.Equal(1, to.SeriesList.Count);
+			Assert.Single(to.SeriesList);
 			ChartDataSeries t = to.SeriesList[0];
 			Assert.Equal("north", t.Label);
 			Assert.Equal(new double[] { 1, 2, 3 }, (double[])t.X.CopyDataOut(typeof(double)));
@@ -180,7 +180,7 @@ public class SaveLoadTests
 			a.SaveChartToFile(file);
 			ChartData cd = a.ChartGroups[1].ChartData;
 			Assert.Throws<InvalidOperationException>(() => cd.LoadDataFromFile(file));
-			Assert.Equal(1, cd.SeriesList.Count);
+			Assert.Single(cd.SeriesList);
 			Assert.Equal("south", cd.SeriesList[0].Label);
 			File.Delete(file); // the failed load let go of the file
 			Assert.False(File.Exists(file));

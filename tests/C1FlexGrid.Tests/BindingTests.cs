@@ -28,6 +28,7 @@ public class BindingTests
 		t.Rows.Add("Ann", 31);
 		t.Rows.Add("Bob", 25);
 		t.Rows.Add("Cid", 47);
+		t.AcceptChanges();
 		return t;
 	}
 

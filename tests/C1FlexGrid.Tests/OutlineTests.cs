@@ -104,10 +104,10 @@ public class OutlineTests
 		Assert.Equal(g.Rows[2].Bottom, g.Rows[5].Top);
 		Assert.Equal(new[] { "before 2,1", "after 2" }, log);
 
-		// left on a collapsed node goes to its parent, right expands
+		// left on a collapsed node goes to its parent; right in the last column expands
 		g.Press(Keys.Left);
 		Assert.Equal(1, g.Row);
-		g.Select(2, 1);
+		g.Select(2, 3);
 		g.Press(Keys.Right);
 		Assert.False(g.Rows[2].Node.Collapsed);
 		Assert.True(g.Rows[3].HeightDisplay > 0);
@@ -177,11 +177,14 @@ public class OutlineTests
 		KeyGrid g = Outlined();
 		g.Tree.Style = TreeStyleFlags.Complete;
 		Rectangle rc = g.GetCellRect(0, 1, false);
-		// button "2": the grand total open, the region totals closed
-		Assert.True(g.Tree.HandleClick(g, 0, 1, new Point(rc.X + g.Tree.Indent + 2, rc.Y + 4)));
+		// button "1": the grand total open, the region totals closed; button "2": all open
+		Assert.True(g.Tree.HandleClick(g, 0, 1, new Point(rc.X + 2, rc.Y + 4)));
 		Assert.False(g.Rows[1].Node.Collapsed);
 		Assert.True(g.Rows[2].Node.Collapsed);
 		Assert.Equal(0, g.Rows[3].HeightDisplay);
+		Assert.True(g.Tree.HandleClick(g, 0, 1, new Point(rc.X + g.Tree.Indent + 2, rc.Y + 4)));
+		Assert.False(g.Rows[2].Node.Collapsed);
+		Assert.False(g.Tree.HandleClick(g, 0, 1, new Point(rc.X + 2 * g.Tree.Indent + 2, rc.Y + 4)));
 		using (Bitmap bmp = new Bitmap(g.Width, g.Height))
 			g.DrawToBitmap(bmp, new Rectangle(Point.Empty, bmp.Size));
 		g.FindForm().Dispose();

@@ -271,10 +271,13 @@ public class SelectionTests
 		Assert.Equal("3,2-5,4", Range(g.Selection));
 		g.Drag(g.Center(2, 1), g.Center(4, 3));
 		Assert.Equal(new[] { 2, 1, 4, 3 }, new[] { g.Row, g.Col, g.RowSel, g.ColSel });
+		// a row header selects its row
+		g.Click(g.Center(4, 0));
+		Assert.Equal("4,1-4,4", Range(g.Selection));
 
 		g.BeforeMouseDown += delegate(object s, BeforeMouseDownEventArgs e) { e.Cancel = e.Y > g.Center(6, 1).Y; };
 		g.Click(g.Center(7, 1));
-		Assert.Equal(2, g.Row);
+		Assert.Equal(4, g.Row);
 		g.Close();
 	}
 
@@ -439,6 +442,34 @@ public class SelectionTests
 		g.AllowSorting = AllowSortingEnum.MultiColumn;
 		g.Click(g.Center(0, 2));
 		Assert.Equal(new object[] { "a", 1, "a", 2, "b", 1, "b", 2 }, new[] { g[1, 1], g[1, 2], g[2, 1], g[2, 2], g[3, 1], g[3, 2], g[4, 1], g[4, 2] });
+		// the glyph goes on the clicked column, and a second click there turns its order
+		g.Click(g.Center(0, 2));
+		Assert.Equal(new object[] { "a", 2, "a", 1, "b", 2, "b", 1 }, new[] { g[1, 1], g[1, 2], g[2, 1], g[2, 2], g[3, 1], g[3, 2], g[4, 1], g[4, 2] });
+		g.Close();
+	}
+
+	[Fact]
+	public void AutoSearch_MovesToTheRowStartingWithTheTypedText_UntilTheDelayPasses()
+	{
+		UserGrid g = UserGrid.OnForm(6, 3);
+		string[] names = { "plum", "fig", "pear", "peach", "apple" };
+		for (int i = 0; i < 5; i++) g[i + 1, 1] = names[i];
+		g.Select(1, 1);
+		g.AutoSearch = AutoSearchEnum.FromCursor;
+		g.AutoSearchDelay = 0.2;
+		g.Type("pea");
+		Assert.Equal(3, g.Row);
+		Assert.Null(g.Editor);
+		g.Type("c");
+		Assert.Equal(4, g.Row);
+		System.Threading.Thread.Sleep(300);
+		// a new search from the cursor, wrapping past the end
+		g.Type("f");
+		Assert.Equal(2, g.Row);
+		g.AutoSearch = AutoSearchEnum.FromTop;
+		System.Threading.Thread.Sleep(300);
+		g.Type("p");
+		Assert.Equal(1, g.Row);
 		g.Close();
 	}
 }

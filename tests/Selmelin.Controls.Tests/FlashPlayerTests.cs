@@ -5,7 +5,7 @@ using Xunit;
 public class FlashPlayerTests : Hosting
 {
     [Fact]
-    public void KeepsItsSettingsOnTheHostedPlayer()
+    public void HostsThePlayerAndKeepsItsSettings()
     {
         FlashPlayer flash = Place(new FlashPlayer { Bounds = new Rectangle(5, 5, 240, 160) });
         Assert.Equal("ShockwaveFlash.ShockwaveFlash", flash.ProgID);
@@ -30,6 +30,8 @@ public class FlashPlayerTests : Hosting
         Assert.Equal(Color.FromArgb(0xFF, 0x33, 0x66, 0x99), flash.BackgroundColor);
         Assert.False(flash.Sound);
 
+        flash.Focus();
+        Assert.True(Hosted(flash).Focused);
         flash.Size = new Size(100, 50);
         Assert.Equal(new Rectangle(0, 0, 100, 50), Hosted(flash).Bounds);
     }

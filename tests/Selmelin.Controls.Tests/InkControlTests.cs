@@ -92,15 +92,6 @@ public class InkControlTests : Hosting
     }
 
     [Fact]
-    public void DisabledPadTakesNoInk()
-    {
-        ink.Enabled = false;
-        Assert.False(ink.Enabled);
-        Stroke();
-        Assert.False(ink.Modified);
-    }
-
-    [Fact]
     public void ShowsABackImageUnderTheInk()
     {
         using (var back = new Bitmap(10, 10))

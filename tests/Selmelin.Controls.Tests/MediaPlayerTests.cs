@@ -1,6 +1,8 @@
 using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
 using Selmelin.CFCOM;
 using Selmelin.WMPCE;
 using Xunit;
@@ -145,6 +147,20 @@ public class MediaPlayerTests : Hosting
         Assert.Equal(2, player.CurrentMarker);
         Assert.Equal(2.5, player.CurrentPosition, 3);
         Assert.Equal(40, player.Volume);
+    }
+
+    [Fact]
+    public void MouseInputReachesTheMouseEventsWhenAskedFor()
+    {
+        ComEventHandler log = (s, e) => seen.Add(e.Name + "(" + string.Join(",", e.Parameters) + ")");
+        player.MouseDown += log;
+        player.MouseMove += log;
+        var input = typeof(Control).GetMethod("OnMouseDown", BindingFlags.Instance | BindingFlags.NonPublic);
+        input.Invoke(Hosted(player), new object[] { new MouseEventArgs(MouseButtons.Left, 1, 30, 40, 0) });
+        Assert.Empty(seen);
+        player.SendMouseClickEvents = true;
+        input.Invoke(Hosted(player), new object[] { new MouseEventArgs(MouseButtons.Right, 1, 30, 40, 0) });
+        Assert.Equal(new[] { "MouseDown(2,0,30,40)" }, seen);
     }
 
     [Fact]

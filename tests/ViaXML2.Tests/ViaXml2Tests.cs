@@ -15,6 +15,7 @@ public class ViaXml2Tests
     public class Calc
     {
         public int Add(int a, int b) { return a + b; }
+        public int Sub(int a, int b) { return a - b; }
         public string Fail(string why) { throw new InvalidOperationException(why); }
     }
 
@@ -175,7 +176,9 @@ public class ViaXml2Tests
             Assert.Equal("x", p["label"]);
             Assert.Equal("label", p.Name[2]);
             p[1] = 11;
-            p.Remove(1);
+            p.Name[1] = "n";
+            Assert.Equal(11, p["n"]);
+            p.Remove("n");
             Assert.Equal(1, p.Count);
             Assert.Equal("x", p[1]);
             Assert.Throws<ComException>(() => p[0]);
@@ -253,6 +256,29 @@ public class ViaXml2Tests
             }
             Assert.Equal("math.add", seen);
             Assert.Equal(1, results);
+        }
+    }
+
+    [Fact]
+    public void SoapCallPassesParametersByName()
+    {
+        using (Gate.OpenGateForTest())
+        using (var site = new RpcSite())
+        using (var client = new VxRpcClient { URL = site.Url, Action = "urn:calc#Sub" })
+        {
+            site.Rpc.AddMethod("Sub", new Calc());
+            client.Request.Protocol = VxProtocolConstants.SOAP | VxProtocolConstants.RPCEncoded | VxProtocolConstants.Schema2001;
+            client.Request.MethodName = "Sub";
+            client.Request.MethodURI = "urn:calc";
+            client.Request.Parameters.Add(3, "b");
+            client.Request.Parameters.Add(2, "a");
+            client.Submit();
+            Assert.NotEqual(0, (int)(client.Response.Protocol & VxProtocolConstants.SOAP));
+            Assert.Equal("urn:calc", client.Response.MethodURI);
+            Assert.Equal(-1, client.Response.Results["return"]);
+            client.Request.MethodName = "Missing";
+            client.Submit();
+            Assert.Equal("SOAP-ENV:Server", client.Response.Fault.Code);
         }
     }
 

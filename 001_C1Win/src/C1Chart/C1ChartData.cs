@@ -470,10 +470,11 @@ namespace C1.Win.C1Chart
                         double[] yh = null;
                         double[] yl = null;
                         double[] yc = null;
-                        // Y1 is read only for HiLo charts, and Y2 and Y3 only for Candle and
-                        // HiLoOpenClose charts, so the extra columns widen the Y range only for
-                        // those chart types.
-                        if (_group.ChartType == Chart2DTypeEnum.HiLo)
+                        // Y1 (the low) is read for the HiLo, Candle and HiLoOpenClose charts, and
+                        // Y2 and Y3 only for Candle and HiLoOpenClose charts, so the extra columns
+                        // widen the Y range only for those chart types.
+                        if (_group.ChartType == Chart2DTypeEnum.HiLo || _group.ChartType == Chart2DTypeEnum.Candle ||
+                            _group.ChartType == Chart2DTypeEnum.HiLoOpenClose)
                             yh = (double[])s.Y1.CopyDataOut(typeof(double[]));
 
                         if (_group.ChartType == Chart2DTypeEnum.Candle ||

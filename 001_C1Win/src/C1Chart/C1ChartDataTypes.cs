@@ -145,7 +145,7 @@ namespace C1.Win.C1Chart
 
                 // Rounding happens before the range test. A value such as 2147483647.4 therefore
                 // still fits, while 2147483647.6 saturates or throws.
-                double xd = Math.Round(d);
+                double xd = Double.IsNaN(d) ? 0 : Math.Round(d);
                 if (xd > Int32.MaxValue)
                 {
                     if (except)
@@ -230,7 +230,7 @@ namespace C1.Win.C1Chart
                     }
                 }
 
-                double xd = Math.Round(d);
+                double xd = Double.IsNaN(d) ? 0 : Math.Round(d);
                 if (xd > (double) Int64.MaxValue)
                 {
                     if (except)
@@ -1805,7 +1805,7 @@ namespace C1.Win.C1Chart
             {
                 return val;
             }
-            return _toRadians(val);
+            return _radiansFromDegrees(val);
         }
 
         /// <summary>
@@ -1815,7 +1815,7 @@ namespace C1.Win.C1Chart
         {
             if (m_degrees)
             {
-                return _toDegrees(val);
+                return _degreesFromRadians(val);
             }
             return val;
         }

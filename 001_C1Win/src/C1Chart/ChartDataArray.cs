@@ -182,9 +182,7 @@ namespace C1.Win.C1Chart
 
         internal double GetElementAsDouble(int index)
         {
-            // The upper bound accepts index equal to Length, one past the last point; the storage
-            // call decides what happens there.
-            if ((index < 0) || (index > m_parent.Length))
+            if ((index < 0) || (index >= m_parent.Length))
                 throw new System.ArgumentOutOfRangeException();
 
             // pointdata is special case
@@ -206,7 +204,7 @@ namespace C1.Win.C1Chart
         {
             get
             {
-                if ((index < 0) || (index > m_parent.Length))
+                if ((index < 0) || (index >= m_parent.Length))
                     throw new System.ArgumentOutOfRangeException();
 
                 // pointdata is special case
@@ -227,7 +225,7 @@ namespace C1.Win.C1Chart
 
             set
             {
-                if ((index < 0) || (index > m_parent.Length))
+                if ((index < 0) || (index >= m_parent.Length))
                     throw new System.ArgumentOutOfRangeException();
                 // An array would convert to several doubles and has no single element value, so it
                 // is rejected before conversion.

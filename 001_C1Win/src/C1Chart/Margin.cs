@@ -12,12 +12,13 @@ namespace C1.Win.C1Chart
 	public class Margin
 	{
 		/// <summary>
-		/// Left null by the parameterless constructor and assigned only by the wrapping
-		/// constructor. Every property dereferences it.
+		/// The parameterless constructor gives the margin values of its own (of no chart); the
+		/// wrapping constructor those of a chart part.
 		/// </summary>
 		internal C1.Win.C1ChartBase.baseChartMargin m_margin = null;
 
 		internal Margin(){
+			m_margin = new C1.Win.C1ChartBase.baseChartMargin(null);
 		}
 
 		/// <summary>

@@ -1,9 +1,10 @@
 // Stands in for the Windows Media Player 6.4 ActiveX control (CLSID 22D6F312-B0F6-11D0-94AB-0080C74C7E95)
 // as 009 hosts it: a player with its open, ready and play states, position, markers, media
-// information and playlist, and the events they raise. Nothing is decoded: a clock stands in for
-// playback; a .wav file gives its length (data size / byte rate), markers (cue points and their
-// labels) and information (its LIST INFO texts); an .asx file gives a playlist of its entries.
-// Other files open with no valid duration. The window is a panel showing the state and the tracker.
+// information and playlist, and the events they raise (mouse events when asked to). Nothing is
+// decoded: a clock stands in for playback; a .wav file gives its length (data size / byte rate),
+// markers (cue points and their labels) and information (its LIST INFO texts); an .asx file gives
+// a playlist of its entries. Other files open with no valid duration. The window is a panel
+// showing the state and the tracker.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -386,6 +387,22 @@ namespace ComHost.Servers
             int old = OpenState;
             OpenState = state;
             if (old != state && SendOpenStateChangeEvents) ComEvents.Fire(this, "OpenStateChange", old, state);
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e) { base.OnMouseDown(e); Mouse(SendMouseClickEvents, "MouseDown", e); }
+        protected override void OnMouseUp(MouseEventArgs e) { base.OnMouseUp(e); Mouse(SendMouseClickEvents, "MouseUp", e); }
+        protected override void OnMouseClick(MouseEventArgs e) { base.OnMouseClick(e); Mouse(SendMouseClickEvents, "Click", e); }
+        protected override void OnMouseDoubleClick(MouseEventArgs e) { base.OnMouseDoubleClick(e); Mouse(SendMouseClickEvents, "DblClick", e); }
+        protected override void OnMouseMove(MouseEventArgs e) { base.OnMouseMove(e); Mouse(SendMouseMoveEvents, "MouseMove", e); }
+
+        /// <summary>(button: 1 left, 2 right, 4 middle; shift: 1 Shift, 2 Ctrl, 4 Alt; x; y) when the flag asks for it.</summary>
+        void Mouse(bool send, string name, MouseEventArgs e)
+        {
+            if (!send) return;
+            short button = (short)(((e.Button & MouseButtons.Left) != 0 ? 1 : 0) | ((e.Button & MouseButtons.Right) != 0 ? 2 : 0) | ((e.Button & MouseButtons.Middle) != 0 ? 4 : 0));
+            Keys keys = ModifierKeys;
+            short shift = (short)(((keys & Keys.Shift) != 0 ? 1 : 0) | ((keys & Keys.Control) != 0 ? 2 : 0) | ((keys & Keys.Alt) != 0 ? 4 : 0));
+            ComEvents.Fire(this, name, button, shift, (float)e.X, (float)e.Y);
         }
 
         protected override void OnPaint(PaintEventArgs e)

@@ -4,6 +4,7 @@
 // record and HTTP headers. The licence check refuses every key and a missing key; no key is made.
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.Collections.Specialized;
 using System.IO;
 using System.IO.Compression;
@@ -24,7 +25,9 @@ namespace ComHost.Servers
             Compression = unchecked((int)0x80041015), SubmitInProgress = unchecked((int)0x80041020), MissingURL = unchecked((int)0x80041022),
             MalformedURL = unchecked((int)0x80041023), MissingProxyPort = unchecked((int)0x80041025), CertificateNotFound = unchecked((int)0x80041027),
             InvalidRPCProtocol = unchecked((int)0x80041030), DataConversion = unchecked((int)0x80041031), UnsupportedType = unchecked((int)0x80041032),
-            MissingMethodName = unchecked((int)0x80041033), UnknownRPCProtocol = unchecked((int)0x80041038), UnknownMethod = unchecked((int)0x80041042),
+            MissingMethodName = unchecked((int)0x80041033), MissingMethodURI = unchecked((int)0x80041034),
+            MissingParameterName = unchecked((int)0x80041035), MissingSOAPBody = unchecked((int)0x8004103A),
+            MissingSOAPRoot = unchecked((int)0x8004103B), UnknownRPCProtocol = unchecked((int)0x80041038), UnknownMethod = unchecked((int)0x80041042),
             RequestNotPosted = unchecked((int)0x80041044);
         static int open;
 
@@ -244,34 +247,61 @@ namespace ComHost.Servers
         }
     }
 
-    /// <summary>Parameters or results: values in order, each with a name (empty when added without one); found by 1-based position or by name.</summary>
-    [ComServer("ViaXML2.VXRpcParameters", Interface = "IVXRpcParameters", Iid = "8C92240C-A85A-11D5-B1BA-0020A6345773")]
-    public class Parameters
+    /// <summary>
+    /// The entries of a parameter list, each a value with a name (empty when added without one),
+    /// found by 1-based position or by name. The names' indexed property sits in this base class
+    /// because one class declares only one name for its indexers.
+    /// </summary>
+    public abstract class NamedValues
     {
-        internal readonly OrderedDictionary List = new OrderedDictionary();
-        int unnamed;
+        internal readonly List<string> Names = new List<string>();
+        internal readonly List<object> Values = new List<object>();
 
-        public int Count { get { return List.Count; } }
-
-        // an unnamed entry gets a key of its own that no name can equal
-        public void Add(object value, string name = "") { List.Add(string.IsNullOrEmpty(name) ? (object)(++unnamed) : name, value); }
-        public void Clear() { List.Clear(); }
-        public void Remove(object index) { List.RemoveAt(At(index)); }
-        public string Name(object index) { return List.Cast<DictionaryEntry>().ElementAt(At(index)).Key as string ?? ""; }
-
-        [IndexerName("Value")]
-        public object this[object index]
+        [IndexerName("Name")]
+        public string this[object index]
         {
-            get { return List[At(index)]; }
-            set { List[At(index)] = value; }
+            get { return Names[At(index)]; }
+            set { Names[At(index)] = value ?? ""; }
         }
 
-        int At(object index)
+        internal int At(object index)
         {
             string name = index as string;
-            int i = name == null ? Convert.ToInt32(index) - 1 : List.Keys.Cast<object>().ToList().IndexOf(name);
-            if (i < 0 || i >= List.Count) throw new Fault(Fault.DISP_E_BADINDEX, "There is no parameter " + index + ".");
+            int i = name == null ? Convert.ToInt32(index) - 1 : name == "" ? -1 : Names.IndexOf(name);
+            if (i < 0 || i >= Values.Count) throw new Fault(Fault.DISP_E_BADINDEX, "There is no parameter " + index + ".");
             return i;
+        }
+    }
+
+    [ComServer("ViaXML2.VXRpcParameters", Interface = "IVXRpcParameters", Iid = "8C92240C-A85A-11D5-B1BA-0020A6345773")]
+    public class Parameters : NamedValues
+    {
+        public int Count { get { return Values.Count; } }
+
+        public void Add(object value, string name = "")
+        {
+            Values.Add(value);
+            Names.Add(name ?? "");
+        }
+
+        public void Clear()
+        {
+            Values.Clear();
+            Names.Clear();
+        }
+
+        public void Remove(object index)
+        {
+            int i = At(index);
+            Values.RemoveAt(i);
+            Names.RemoveAt(i);
+        }
+
+        [IndexerName("Value")]
+        public new object this[object index]
+        {
+            get { return Values[At(index)]; }
+            set { Values[At(index)] = value; }
         }
     }
 

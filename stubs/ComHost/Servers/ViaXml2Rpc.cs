@@ -1,6 +1,6 @@
 // Part of the COM host stand-in for the XML-RPC/HTTP component that 025 wraps (ProgIDs
-// ViaXML2.*): XML-RPC requests and responses (the protocol as published at xmlrpc.com; SOAP
-// is refused with InvalidRPCProtocol), the RPC client that posts a request over HTTP, and the RPC
+// ViaXML2.*): RPC requests and responses in XML-RPC (as published at xmlrpc.com) or SOAP 1.1
+// (ViaXml2Soap.cs), the RPC client that posts a request over HTTP, and the RPC
 // server that answers a request handed over by an HTTP server through its events PreProcess,
 // UnknownMethod and PostProcess. Submit, ProcessRequest, Serialize and Parse pass the licence check.
 using System;
@@ -88,10 +88,10 @@ namespace ComHost.Servers
         public static void WriteParams(XmlWriter w, Parameters list)
         {
             w.WriteStartElement("params");
-            foreach (DictionaryEntry p in list.List)
+            foreach (object v in list.Values)
             {
                 w.WriteStartElement("param");
-                Write(w, p.Value);
+                Write(w, v);
                 w.WriteEndElement();
             }
             w.WriteEndElement();
@@ -134,12 +134,14 @@ namespace ComHost.Servers
         /// <summary>Appends the message's text to the stream.</summary>
         internal void Write(ByteStream stream, int encoding)
         {
-            if ((Protocol & XMLRPC) == 0) throw new Fault(Vx.InvalidRPCProtocol, "Only XML-RPC is served here.");
+            bool soap = (Protocol & Soap.SOAP) != 0;
+            if (!soap && (Protocol & XMLRPC) == 0) throw new Fault(Vx.InvalidRPCProtocol, "The protocol is neither XML-RPC nor SOAP.");
             var text = new MemoryStream();
             using (XmlWriter w = XmlWriter.Create(text, new XmlWriterSettings { Encoding = Vx.Text(encoding) }))
             {
                 w.WriteStartDocument();
-                Write(w);
+                if (soap) Soap.Envelope(w, Protocol, () => WriteSoap(w));
+                else Write(w);
             }
             stream.WriteBinary(text.ToArray());
         }
@@ -156,11 +158,20 @@ namespace ComHost.Servers
             }
             catch (XmlException x) { throw new Fault(Vx.XML, x.Message); }
             Reset();
-            Read(doc.DocumentElement);
+            if (doc.DocumentElement.LocalName != "Envelope")
+            {
+                Read(doc.DocumentElement);
+                return;
+            }
+            int protocol;
+            ReadSoap(Soap.Body(doc.DocumentElement, out protocol));
+            Protocol = protocol;
         }
 
         protected abstract void Write(XmlWriter w);
         protected abstract void Read(XmlElement root);
+        protected abstract void WriteSoap(XmlWriter w);
+        protected abstract void ReadSoap(XmlElement root);
 
         protected static void Expect(XmlElement root, string name)
         {
@@ -197,6 +208,26 @@ namespace ComHost.Servers
             if (name == null || name.InnerText.Trim() == "") throw new Fault(Vx.MissingMethodName, "The request has no method name.");
             MethodName = name.InnerText.Trim();
             XmlRpc.ReadParams(root, parameters);
+        }
+
+        protected override void WriteSoap(XmlWriter w)
+        {
+            if (string.IsNullOrEmpty(MethodName)) throw new Fault(Vx.MissingMethodName, "The request has no method name.");
+            if (string.IsNullOrEmpty(MethodURI)) throw new Fault(Vx.MissingMethodURI, "The request has no method URI.");
+            w.WriteStartElement("m", MethodName, MethodURI);
+            for (int i = 0; i < parameters.Count; i++)
+            {
+                if (parameters.Names[i] == "") throw new Fault(Vx.MissingParameterName, "Parameter " + (i + 1) + " has no name.");
+                Soap.Write(w, parameters.Names[i], parameters.Values[i], Protocol);
+            }
+            w.WriteEndElement();
+        }
+
+        protected override void ReadSoap(XmlElement root)
+        {
+            MethodName = root.LocalName;
+            MethodURI = root.NamespaceURI;
+            foreach (XmlElement p in root.ChildNodes.OfType<XmlElement>()) parameters.Add(Soap.Read(p), p.LocalName);
         }
     }
 
@@ -250,6 +281,40 @@ namespace ComHost.Servers
                 String = body.Exists("faultString") ? Convert.ToString(body["faultString"], CultureInfo.InvariantCulture) : "",
             };
         }
+
+        /// <summary>A fault, or the results in an element named after the method + "Response"; a result without a name is "return".</summary>
+        protected override void WriteSoap(XmlWriter w)
+        {
+            if (Fault != null)
+            {
+                w.WriteStartElement("SOAP-ENV", "Fault", Soap.Env);
+                w.WriteElementString("faultcode", Fault.Code);
+                w.WriteElementString("faultstring", Fault.String);
+                if (!string.IsNullOrEmpty(Fault.Actor)) w.WriteElementString("faultactor", Fault.Actor);
+                if (Fault.Detail != null) Soap.Write(w, "detail", Fault.Detail, Protocol);
+                w.WriteEndElement();
+                return;
+            }
+            if (string.IsNullOrEmpty(MethodURI)) w.WriteStartElement(MethodName + "Response");
+            else w.WriteStartElement("m", MethodName + "Response", MethodURI);
+            for (int i = 0; i < results.Count; i++) Soap.Write(w, results.Names[i] == "" ? "return" : results.Names[i], results.Values[i], Protocol);
+            w.WriteEndElement();
+        }
+
+        protected override void ReadSoap(XmlElement root)
+        {
+            if (root.LocalName == "Fault" && root.NamespaceURI == Soap.Env)
+            {
+                Func<string, string> text = n => root[n] == null ? "" : root[n].InnerText;
+                Fault = new RpcFault { Code = text("faultcode"), String = text("faultstring"), Actor = text("faultactor") };
+                if (root["detail"] != null) Fault.Detail = Soap.Read(root["detail"]);
+                return;
+            }
+            string name = root.LocalName;
+            MethodName = name.EndsWith("Response", StringComparison.Ordinal) ? name.Remove(name.Length - 8) : name;
+            MethodURI = root.NamespaceURI;
+            foreach (XmlElement r in root.ChildNodes.OfType<XmlElement>()) results.Add(Soap.Read(r), r.LocalName);
+        }
     }
 
     [ComServer("ViaXML2.VXRPCClient", Interface = "IVXRPCClient", Iid = "8C92240D-A85A-11D5-B1BA-0020A6345773")]
@@ -284,7 +349,7 @@ namespace ComHost.Servers
             request.Write(body, RequestEncoding);
             var headers = new HttpHeaders();
             headers["Content-Type"] = "text/xml";
-            if (Action != "") headers["SOAPAction"] = Action;
+            if ((request.Protocol & Soap.SOAP) != 0) headers["SOAPAction"] = "\"" + Action + "\"";
             var answer = new HttpResponse();
             Send("POST", URL, null, Username, Password, headers, body.Bytes, answer);
             if (answer.Status != 200) throw new Fault(Fault.E_FAIL, "HTTP " + answer.Status + " " + answer.Message);
@@ -331,6 +396,8 @@ namespace ComHost.Servers
                 }
                 call.Read(new ByteStream(body), RequestEncoding);
                 answer.MethodName = call.MethodName;
+                answer.MethodURI = call.MethodURI;
+                answer.Protocol = call.Protocol;
                 var handled = new ByRef(false);
                 ComEvents.Fire(this, "PreProcess", call, answer, handled);
                 if (!true.Equals(handled.Value)) ComEvents.Fire(this, "UnknownMethod", call, answer, handled);
@@ -339,7 +406,8 @@ namespace ComHost.Servers
             catch (Fault f)
             {
                 answer.Results.Clear();
-                answer.Fault = new RpcFault { Code = f.HResult.ToString(CultureInfo.InvariantCulture), String = f.Message };
+                bool soap = (answer.Protocol & Soap.SOAP) != 0;
+                answer.Fault = new RpcFault { Code = soap ? "SOAP-ENV:Server" : f.HResult.ToString(CultureInfo.InvariantCulture), String = f.Message };
             }
             ComEvents.Fire(this, "PostProcess", call, answer);
             var text = new ByteStream();

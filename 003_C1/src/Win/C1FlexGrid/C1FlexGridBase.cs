@@ -2519,8 +2519,9 @@ namespace C1.Win.C1FlexGrid
 			}
 			else
 			{
-				// sort unbound grid
+				// sort unbound grid; the glyph goes on the clicked column (the range puts it on col1)
 				Sort(SortFlags.UseColSort, col1, col);
+				ShowSortAt(SortFlags.UseColSort, col);
 			}
 			// Passing column -1 keeps the cursor row in view after rows have moved, without
 			// scrolling horizontally.

@@ -33,11 +33,11 @@ namespace C1.Win.C1FlexGrid
 		{
 			if (!force && key < ' ') return false;
 			if (!FinishEditing(false) || !_grid.CanStartEdit(row, col)) return false;
+			if (key == ' ' && _grid.GetCellCheck(row, col) != CheckEnum.None)
+				return ToggleCheck(row, col);
 			EditorTypeEnum type = GetEditorType(row, col);
 			if (type == EditorTypeEnum.None || type == EditorTypeEnum.PopUp)
 			{
-				if (key == ' ' && _grid.GetCellCheck(row, col) != CheckEnum.None)
-					return ToggleCheck(row, col);
 				if (type == EditorTypeEnum.PopUp && key == '\r')
 				{
 					_grid.OnCellButtonClick(row, col);

@@ -92,7 +92,12 @@ namespace C1.Win.C1FlexGrid
 				e.Handled = true;
 				return;
 			}
-			if (_grid.Row >= 0 && _grid.Col >= 0 && _grid.StartEditing(_grid.Row, _grid.Col, ch, false))
+			int row = _grid.Row, col = _grid.Col;
+			if (row < 0 || col < 0) return;
+			// a space toggles the check boxes of the whole selection, which stays
+			if (ch == ' ' && _grid.GetCellCheck(row, col) != CheckEnum.None)
+				e.Handled = _grid.EditHandler.StartEditing(row, col, ch, false);
+			else if (_grid.StartEditing(row, col, ch, false))
 				e.Handled = true;
 		}
 		// adds the character to the text searched for and moves to the first row that starts with it

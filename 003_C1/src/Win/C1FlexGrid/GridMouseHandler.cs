@@ -130,7 +130,10 @@ namespace C1.Win.C1FlexGrid
 			if (_col < cols.Fixed)
 			{
 				_mode = Mode.RowHeader;
-				SelectCell(_row, cols.Fixed);
+				if (g.SelectionMode == SelectionModeEnum.ListBox)
+					SelectCell(_row, cols.Fixed);
+				else
+					g.Select(_row, cols.Fixed, _row, cols.Count - 1, false);
 				return;
 			}
 

@@ -171,8 +171,9 @@ namespace C1.Win.C1FlexGrid
 		}
 
 		/// <summary>
-		/// The tree column's header with the button bar: one button per level (1 shows the top
-		/// nodes only, the last one everything), then the header's content.
+		/// The tree column's header with the button bar: one button per node level (button k opens
+		/// the nodes above level k and closes the others, so the last one opens all), then the
+		/// header's content.
 		/// </summary>
 		internal void DrawButtonBar(Graphics g, C1.Win.C1FlexGrid.Util.Styles.Style s, Rectangle rc, string str, Image img)
 		{
