@@ -81,6 +81,22 @@ public class ChartTypeTests
 	}
 
 	[Fact]
+	public void InvertedAreaLaysBarsAlongTheVerticalXAxis()
+	{
+		C1Chart chart = NewChart(Chart2DTypeEnum.Bar, new double[] { 4, 8 });
+		chart.ChartArea.Inverted = true;
+		using (Bitmap b = Draw(chart))
+		{
+			Point top = Pos(chart, 0, 1), mid = Coord(chart, 2, 4);
+			Assert.Equal(Coord(chart, 2, 8), top);
+			Assert.Equal(top.Y, mid.Y);
+			Assert.True(mid.X < top.X);
+			Assert.True(Near(b.GetPixel(mid.X, mid.Y), SeriesColor(chart, 0)));
+			Assert.True(Near(b.GetPixel(mid.X, Coord(chart, 1.5, 4).Y), Color.White));
+		}
+	}
+
+	[Fact]
 	public void StackedBarsAndAreasSumTheSeriesAndAHoleAddsNothing()
 	{
 		C1Chart chart = NewChart(Chart2DTypeEnum.Bar, new double[] { 4, 6, 8 }, new double[] { 5, Hole, 7 });

@@ -262,4 +262,20 @@ public class EditTests
 		Assert.Equal(new[] { "down 13", "press w", "up W 2,2", "down 13" }, log);
 		g.Close();
 	}
+
+	[Fact]
+	public void FocusMovingToAnotherControl_CommitsTheEdit()
+	{
+		UserGrid g = UserGrid.OnForm(10, 4);
+		TextBox other = new TextBox();
+		g.FindForm().Controls.Add(other);
+		g.Select(2, 2);
+		g.Type("n");
+		Assert.True(g.Editor.Focused);
+		other.Focus();
+		Application.DoEvents();
+		Assert.Null(g.Editor);
+		Assert.Equal("n", g[2, 2]);
+		g.Close();
+	}
 }

@@ -394,7 +394,7 @@ namespace C1.Win.C1Chart
 	/// <summary>Picks the element type of a data array from a list.</summary>
 	public class DataTypeEditor : UITypeEditor
 	{
-		static readonly Type[] Types = { typeof(double), typeof(float), typeof(int), typeof(short), typeof(DateTime), typeof(decimal) };
+		static readonly Type[] Types = { typeof(double), typeof(float), typeof(int), typeof(long), typeof(DateTime), typeof(decimal) };
 
 		public override UITypeEditorEditStyle GetEditStyle(ITypeDescriptorContext context) { return UITypeEditorEditStyle.DropDown; }
 

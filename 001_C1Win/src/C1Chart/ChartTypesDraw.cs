@@ -34,6 +34,15 @@ namespace C1.Win.C1Chart
 			ip.Draw(g);
 		}
 
+		/// <summary>Stacks pd on the series before it (a hole counting as 0), at the same X or, byIndex, the same point index.</summary>
+		PointD[] Stack(DataStacker st, PointD[] pd, bool byIndex)
+		{
+			PointD[] z = new PointD[pd.Length];
+			for (int i = 0; i < pd.Length; i++) z[i] = new PointD(byIndex ? i : pd[i].X, Hole(pd[i].Y) ? 0 : pd[i].Y);
+			st.StacksPoints(z, false);
+			return st.PointDs;
+		}
+
 		/// <summary>The value bars and areas grow from: 0 held inside the axis range (the axis minimum on a log axis).</summary>
 		double BaseValue()
 		{
@@ -187,14 +196,7 @@ namespace C1.Win.C1Chart
 				{
 					ChartDataSeries s = sl[si];
 					if (s.Display == SeriesDisplayEnum.Exclude) continue;
-					PointD[] pd = s.PointData.CopyDataOutPD(), tops = pd;
-					if (stacked)
-					{
-						PointD[] z = new PointD[pd.Length];
-						for (int i = 0; i < pd.Length; i++) z[i] = new PointD(pd[i].X, Hole(pd[i].Y) ? 0 : pd[i].Y);
-						st.StacksPoints(z, false);
-						tops = st.PointDs;
-					}
+					PointD[] pd = s.PointData.CopyDataOutPD(), tops = stacked ? Stack(st, pd, false) : pd;
 					using (Brush b = new SolidBrush(s.LineStyle.Color))
 						for (int i = 0; i < pd.Length; i++)
 						{
@@ -399,14 +401,7 @@ namespace C1.Win.C1Chart
 			{
 				ChartDataSeries s = Series[si];
 				if (s.Display == SeriesDisplayEnum.Exclude) { for (int i = 0; i < m_pos[si].Length; i++) m_pos[si][i] = PointD.nopoint; continue; }
-				PointD[] pd = s.PointData.CopyDataOutPD(), ys = pd;
-				if (stacked)
-				{
-					PointD[] z = new PointD[pd.Length];
-					for (int i = 0; i < pd.Length; i++) z[i] = new PointD(radar ? i : pd[i].X, Hole(pd[i].Y) ? 0 : pd[i].Y);
-					st.StacksPoints(z, false);
-					ys = st.PointDs;
-				}
+				PointD[] pd = s.PointData.CopyDataOutPD(), ys = stacked ? Stack(st, pd, radar) : pd;
 				for (int i = 0; i < pd.Length; i++)
 				{
 					bool hole = Hole(pd[i].Y) || (!radar && Hole(pd[i].X));

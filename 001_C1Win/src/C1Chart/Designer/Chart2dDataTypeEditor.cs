@@ -77,7 +77,7 @@ namespace C1.Win.C1Chart.Designer
 			}
 			else
 			{
-				frm.editorColumnData = newEditorColumnFromArray(cda.m_arrayIndex.ToString(), cda);
+				frm.editorColumnData = new editorColumn[] { newEditorColumnFromArray(cda.m_arrayIndex.ToString(), cda) };
 			}
 		}
 		private void modifyChartDataArray(object value, Chart2dDataEditor frm)

@@ -34,6 +34,9 @@ namespace C1.Win.C1Chart.Designer
 		protected abstract string getFormCaption();
 
 		protected override bool CanRemoveInstance(object value) { return false; }
+
+		/// <summary>The form adds, removes and orders nothing here: Up and Down act on the collection itself.</summary>
+		protected override object SetItems(object editValue, object[] value) { return editValue; }
 		protected override Type[] CreateNewItemTypes() { return new Type[0]; }
 
 		/// <summary>The item shown in the form's property grid.</summary>
@@ -59,7 +62,7 @@ namespace C1.Win.C1Chart.Designer
 			m_form = base.CreateCollectionForm();
 			m_form.Text = getFormCaption();
 			Button up = new Button(), down = new Button();
-			up.Text = "Up"; down.Text = "Down";
+			up.Text = up.Name = "Up"; down.Text = down.Name = "Down";
 			up.Dock = down.Dock = DockStyle.Bottom;
 			up.Click += delegate { DoUp(); };
 			down.Click += delegate { DoDown(); };
@@ -115,7 +118,10 @@ namespace C1.Win.C1Chart.Designer
 		}
 	}
 
-	/// <summary>A table of the columns of one series; OK writes the edited values back into the columns.</summary>
+	/// <summary>
+	/// A table of the columns of one series; a hole shows as an empty cell, and an empty cell is a
+	/// hole. OK writes the edited values back into the columns.
+	/// </summary>
 	public class Chart2dDataEditor : Form
 	{
 		readonly DataGridView m_grid = new DataGridView();
@@ -153,7 +159,11 @@ namespace C1.Win.C1Chart.Designer
 				for (int r = 0; r < rows; r++)
 				{
 					object[] vals = new object[cols.Length];
-					for (int c = 0; c < cols.Length; c++) vals[c] = r < cols[c].DataArray.Length ? cols[c].DataArray.GetValue(r) : cols[c].Hole;
+					for (int c = 0; c < cols.Length; c++)
+					{
+						object v = r < cols[c].DataArray.Length ? cols[c].DataArray.GetValue(r) : cols[c].Hole;
+						vals[c] = cols[c].IsHole != null && cols[c].IsHole(v) ? null : v;
+					}
 					m_grid.Rows.Add(vals);
 				}
 			}

@@ -9,7 +9,9 @@ namespace C1.Win.C1FlexGrid
 	/// AllowResizing permits), on the frozen boundary in the data moves it (AllowFreezing), on a
 	/// column header sorts it when released in place (AllowSorting) or drags it when moved
 	/// (AllowDragging), on a row header selects or drags the row, on a cell selects it (Shift
-	/// extends, list box: Ctrl toggles) and dragging extends the selection.
+	/// extends, list box: Ctrl toggles) and dragging extends the selection; the editor then sees
+	/// the click (cell buttons, check boxes). A double click on a header's edge fits the column
+	/// to its content, on a cell opens the editor.
 	/// </summary>
 	internal class GridMouseHandler
 	{
