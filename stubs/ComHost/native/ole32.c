@@ -1,4 +1,4 @@
-/* Stands in for Windows' Ole32.dll: CoRegisterMessageFilter, as 030's MessageFilter calls it.
+/* Part of the native stand-in library (libcomhost.so). Stands in for Windows' Ole32.dll: CoRegisterMessageFilter, as 030's MessageFilter calls it.
    Keeps one message filter per thread, hands back the one it replaces; answers S_OK. */
 typedef struct Unknown Unknown;
 typedef struct {
