@@ -9,11 +9,11 @@ using Xunit;
 // DataSource, DataMember and SetDataBinding
 public class BindingTests
 {
-	static C1FlexGrid OnForm()
+	static OutlineTests.KeyGrid OnForm()
 	{
 		Form f = new Form();
 		f.ClientSize = new Size(400, 300);
-		C1FlexGrid g = new C1FlexGrid();
+		OutlineTests.KeyGrid g = new OutlineTests.KeyGrid();
 		g.Dock = DockStyle.Fill;
 		f.Controls.Add(g);
 		f.Show();
@@ -47,6 +47,7 @@ public class BindingTests
 		Assert.Equal("Name", g[0, 1]);
 		Assert.Equal("Age", g.Cols[2].Name);
 		Assert.Equal(typeof(int), g.Cols[2].DataType);
+		Assert.True(g.Cols[1].Width > 0);
 		Assert.Equal("Bob", g[2, 1]);
 		Assert.Equal(25, g[2, 2]);
 
@@ -70,9 +71,9 @@ public class BindingTests
 	}
 
 	[Fact]
-	public void DataView_ShowsItsRowsInItsOrder_WithTheSortGlyph()
+	public void DataView_ShowsItsRowsInItsOrder_AndAHeaderClickSortsIt()
 	{
-		C1FlexGrid g = OnForm();
+		OutlineTests.KeyGrid g = OnForm();
 		DataView v = new DataView(People());
 		v.RowFilter = "Age > 26";
 		v.Sort = "Age DESC";
@@ -83,15 +84,23 @@ public class BindingTests
 		Assert.Same(g.Cols[2], g._grid._mouseSortCol);
 		Assert.Equal(SortFlags.Descending, g.Cols[2].Sort);
 
-		// sorting the bound grid sorts the view
-		g.Cols[1].Sort = SortFlags.Ascending;
-		g._grid._dataSource.Sort(SortFlags.UseColSort, 1, 1);
-		Assert.Equal("Name", v.Sort.Split(' ')[0].Trim('[', ']'));
+		// a click on a header sorts the view, a second one the other way
+		g.ClickAt(0, 1);
 		Assert.Equal("Ann", g[1, 1]);
 		Assert.Same(g.Cols[1], g._grid._mouseSortCol);
+		g.ClickAt(0, 1);
+		Assert.Equal("Cid", g[1, 1]);
+		Assert.Equal(SortFlags.Descending, g.Cols[1].Sort);
+		Assert.Contains("DESC", v.Sort);
 
-		// an edit that takes the row out of the filter takes it out of the grid
-		g[1, 2] = 20;
+		// with several keys the glyph goes on the clicked column
+		g.AllowSorting = AllowSortingEnum.MultiColumn;
+		g.ClickAt(0, 2);
+		Assert.Same(g.Cols[2], g._grid._mouseSortCol);
+		Assert.Equal(2, v.Sort.Split(',').Length);
+
+		// an edit that takes the last row out of the filter takes it out of the grid
+		g[2, 2] = 20;
 		Assert.Equal(2, g.Rows.Count);
 		Assert.Equal("Cid", g[1, 1]);
 		g.FindForm().Dispose();

@@ -11,6 +11,19 @@ public class OutlineTests
 	internal class KeyGrid : C1FlexGrid
 	{
 		public void Press(Keys k) { OnKeyDown(new KeyEventArgs(k)); }
+		public void ClickAt(int row, int col)
+		{
+			Rectangle rc = GetCellRect(row, col, false);
+			MouseEventArgs e = new MouseEventArgs(MouseButtons.Left, 1, rc.X + rc.Width / 2, rc.Y + rc.Height / 2, 0);
+			OnMouseDown(e);
+			OnMouseUp(e);
+		}
+		public void ClickAt(Point pt)
+		{
+			MouseEventArgs e = new MouseEventArgs(MouseButtons.Left, 1, pt.X, pt.Y, 0);
+			OnMouseDown(e);
+			OnMouseUp(e);
+		}
 	}
 
 	// region, product, amount rows, grouped by region, on a shown form
@@ -155,7 +168,7 @@ public class OutlineTests
 		Rectangle rc = g.GetCellRect(5, 1, false);
 		int indent = g.Tree.Indent;
 		// the level-1 symbol's box is the second indent of the cell
-		Assert.True(g.Tree.HandleClick(g, 5, 1, new Point(rc.X + indent + indent / 2, rc.Y + rc.Height / 2)));
+		g.ClickAt(new Point(rc.X + indent + indent / 2, rc.Y + rc.Height / 2));
 		Assert.True(g.Rows[5].Node.Collapsed);
 		Assert.False(g.Tree.HandleClick(g, 5, 1, new Point(rc.X + 3 * indent, rc.Y + 2)));
 
@@ -178,11 +191,11 @@ public class OutlineTests
 		g.Tree.Style = TreeStyleFlags.Complete;
 		Rectangle rc = g.GetCellRect(0, 1, false);
 		// button "1": the grand total open, the region totals closed; button "2": all open
-		Assert.True(g.Tree.HandleClick(g, 0, 1, new Point(rc.X + 2, rc.Y + 4)));
+		g.ClickAt(new Point(rc.X + g.Tree.Indent / 2, rc.Y + 4));
 		Assert.False(g.Rows[1].Node.Collapsed);
 		Assert.True(g.Rows[2].Node.Collapsed);
 		Assert.Equal(0, g.Rows[3].HeightDisplay);
-		Assert.True(g.Tree.HandleClick(g, 0, 1, new Point(rc.X + g.Tree.Indent + 2, rc.Y + 4)));
+		g.ClickAt(new Point(rc.X + g.Tree.Indent * 3 / 2, rc.Y + 4));
 		Assert.False(g.Rows[2].Node.Collapsed);
 		Assert.False(g.Tree.HandleClick(g, 0, 1, new Point(rc.X + 2 * g.Tree.Indent + 2, rc.Y + 4)));
 		using (Bitmap bmp = new Bitmap(g.Width, g.Height))

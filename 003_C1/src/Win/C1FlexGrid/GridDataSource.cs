@@ -126,16 +126,32 @@ namespace C1.Win.C1FlexGrid
 			}
 		}
 
-		/// <summary>Shows the sort glyph on the column the list is sorted by (none if unsorted).</summary>
+		/// <summary>
+		/// Shows the sort glyph on the column the list is sorted by, the last key of several (none
+		/// if unsorted).
+		/// </summary>
 		internal void UpdateSortGlyph()
 		{
 			IBindingList bl = _list as IBindingList;
+			IBindingListView blv = _list as IBindingListView;
+			PropertyDescriptor pd = null;
+			ListSortDirection dir = ListSortDirection.Ascending;
+			if (blv != null && blv.SupportsAdvancedSorting && blv.SortDescriptions != null && blv.SortDescriptions.Count > 0)
+			{
+				ListSortDescription last = blv.SortDescriptions[blv.SortDescriptions.Count - 1];
+				pd = last.PropertyDescriptor;
+				dir = last.SortDirection;
+			}
+			else if (bl != null && bl.SupportsSorting && bl.IsSorted)
+			{
+				pd = bl.SortProperty;
+				dir = bl.SortDirection;
+			}
 			int col = -1;
-			if (bl != null && bl.SupportsSorting && bl.IsSorted && bl.SortProperty != null)
-				foreach (DictionaryEntry de in _props)
-					if (((PropertyDescriptor)de.Value).Name == bl.SortProperty.Name)
-						col = ((Column)de.Key).Index;
-			_grid.ShowSortAt(col < 0 ? SortFlags.None : bl.SortDirection == ListSortDirection.Ascending ? SortFlags.Ascending : SortFlags.Descending, col);
+			foreach (DictionaryEntry de in _props)
+				if (pd != null && ((PropertyDescriptor)de.Value).Name == pd.Name)
+					col = ((Column)de.Key).Index;
+			_grid.ShowSortAt(col < 0 ? SortFlags.None : dir == ListSortDirection.Ascending ? SortFlags.Ascending : SortFlags.Descending, col);
 		}
 		/// <summary>
 		/// Sorts the list by the bound columns col1 to col2 (each by its own Sort order with

@@ -139,7 +139,8 @@ namespace C1.Win.C1FlexGrid
 			if (_dataSource != null && _dataSource.IsBound(row, col))
 			{
 				bool done = _dataSource.SetValue(row, col, data);
-				Changed(row, col, cell);
+				// the list may have reloaded the grid (a filter took the row out)
+				if (!IsBadRowCol(row, col)) Changed(row, col, cell);
 				return done;
 			}
 			cell.Data = data;

@@ -122,6 +122,8 @@ namespace C1.Win.C1FlexGrid
 				return;
 			}
 			if (_row < 0 || _col < 0) return;
+			// outline: a node's symbol box or a level button of the button bar
+			if (g._grid._tree.HandleClick(g, _row, _col, e.Location)) return;
 
 			// headers: sort or drag a column, select or drag a row
 			if (_row < rows.Fixed)
