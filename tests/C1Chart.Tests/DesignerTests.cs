@@ -184,12 +184,12 @@ public class DesignerTests
 			pages++;
 			Assert.Equal(Chart2DTypeEnum.Bar, chart.ChartGroups[0].ChartType);
 			ListBox series = F<ListBox>(w, "lbSer");
-			Assert.Equal(1, series.Items.Count);
+			Assert.Single(series.Items);
 			F<Button>(w, "btnAddSer").PerformClick();
 			Assert.Equal(2, series.Items.Count);
 			series.SelectedIndex = 0;
 			F<Button>(w, "btnRemSer").PerformClick();
-			Assert.Equal(1, series.Items.Count);
+			Assert.Single(series.Items);
 			PropertyGrid pgSer = F<PropertyGrid>(w, "pgSer");
 			series.SelectedIndex = 0;
 			GridItem label = Item(pgSer, "Label");

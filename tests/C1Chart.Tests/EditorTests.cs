@@ -34,15 +34,31 @@ public class EditorTests
 
 	static Button ButtonOf(Control f, string text) { return (Button)Find(f, c => c is Button && c.Text == text); }
 
-	static void WhenShown(Form except, Action<Form> act)
+	/// <summary>
+	/// Acts on the first other form that shows. The check is posted to the host from another
+	/// thread: the grid's drop-down loop dispatches posted calls but runs no timers.
+	/// </summary>
+	static void WhenShown(Form host, Action<Form> act)
 	{
-		Timer t = new Timer();
-		t.Interval = 50;
-		t.Tick += delegate
+		bool done = false;
+		System.Threading.Thread t = new System.Threading.Thread(() =>
 		{
-			foreach (Form f in new ArrayList(Application.OpenForms))
-				if (f != except && f.Visible) { t.Stop(); t.Dispose(); act(f); return; }
-		};
+			while (!done)
+			{
+				System.Threading.Thread.Sleep(50);
+				try
+				{
+					host.BeginInvoke((MethodInvoker)delegate
+					{
+						if (done) return;
+						foreach (Form f in new ArrayList(Application.OpenForms))
+							if (f != host && f.Visible) { done = true; act(f); return; }
+					});
+				}
+				catch (InvalidOperationException) { return; } // the host closed first
+			}
+		});
+		t.IsBackground = true;
 		t.Start();
 	}
 

@@ -66,10 +66,9 @@ namespace C1.Win.C1Chart
                     {
                         cds = (ChartDataSeries)value;
 
-                        if (cds != null)
+                        // A series of no group yet (new in the collection editor) shows all.
+                        if (cds != null && cds._group != null)
                         {
-                            // This throws if the series has no group, when its data parent is null
-                            // or has none.
                             string[] properties = GetHiddenProperties(cds._group.ChartType);
                             PropertyDescriptorCollection col = new PropertyDescriptorCollection(null);
 
