@@ -324,10 +324,9 @@ namespace ComHost
             return IntPtr.Zero;
         }
 
-        // #20: the host records the licence text; it makes nothing licensed
+        // #20: a licence text for the controls; the host takes it and makes nothing licensed
         static IntPtr AddLicense(IntPtr pText, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f)
         {
-            lock (Registry.Licenses) Registry.Licenses.Add(Utf8(pText));
             return IntPtr.Zero;
         }
 

@@ -71,7 +71,7 @@ namespace ComHost
             if (a is DateTime || b is DateTime)
                 return Convert.ToDateTime(a, CultureInfo.InvariantCulture).CompareTo(Convert.ToDateTime(b, CultureInfo.InvariantCulture));
             if (a is bool || b is bool) return Convert.ToBoolean(a).CompareTo(Convert.ToBoolean(b));
-            if (!(a is string) && !(b is string) || (IsNumber(a) && IsNumber(b)))
+            if (IsNumber(a) && IsNumber(b))
                 return Convert.ToDouble(a, CultureInfo.InvariantCulture).CompareTo(Convert.ToDouble(b, CultureInfo.InvariantCulture));
             return string.Compare(a.ToString(), b.ToString(), StringComparison.OrdinalIgnoreCase);
         }

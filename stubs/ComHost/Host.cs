@@ -134,7 +134,6 @@ namespace ComHost
     /// <summary>The servers: every class of this assembly marked [ComServer].</summary>
     public static class Registry
     {
-        public static readonly List<string> Licenses = new List<string>();
         static readonly Dictionary<string, Type> byName = new Dictionary<string, Type>(StringComparer.OrdinalIgnoreCase);
 
         static Registry()

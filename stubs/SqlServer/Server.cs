@@ -350,7 +350,7 @@ namespace SqlServerStandIn
                     {
                         do
                         {
-                            if (r.FieldCount > 0) done = Result(r, done);
+                            if (r.FieldCount > 0) Result(r, done);
                         } while (r.NextResult());
                         return r.RecordsAffected;
                     }
@@ -362,7 +362,7 @@ namespace SqlServerStandIn
             }
         }
 
-        byte Result(SqliteDataReader r, byte done)
+        void Result(SqliteDataReader r, byte done)
         {
             var rows = new List<object[]>();
             while (r.Read())
@@ -424,7 +424,6 @@ namespace SqlServerStandIn
                 }
             }
             Done(done, 0x11, rows.Count);
-            return done;
         }
     }
 }

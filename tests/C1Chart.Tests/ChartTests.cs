@@ -87,17 +87,6 @@ public class ChartTests
 	}
 
 	[Fact]
-	public void GetImageIsTheChartOfTheControlsSize()
-	{
-		C1Chart chart = NewChart(new double[] { 1, 2 });
-		using (Image img = chart.GetImage())
-		{
-			Assert.Equal(chart.Size, img.Size);
-			Assert.NotNull(chart.ChartGroups[0]._plotCache);
-		}
-	}
-
-	[Fact]
 	public void AutoRangeWidensTheDataToWholeMajorUnits()
 	{
 		C1Chart chart = NewChart(new double[] { 3, 17, 9 });

@@ -177,6 +177,20 @@ public class BindingTests
 	}
 
 	[Fact]
+	public void BoolColumn_ShowsTheTablesValuesAsCheckBoxes()
+	{
+		C1FlexGrid g = OnForm();
+		DataTable t = new DataTable();
+		t.Columns.Add("Done", typeof(bool));
+		t.Rows.Add(true);
+		t.Rows.Add(false);
+		g.DataSource = t;
+		Assert.Equal(CheckEnum.Checked, g.GetCellCheck(1, 1));
+		Assert.Equal(CheckEnum.Unchecked, g.GetCellCheck(2, 1));
+		g.FindForm().Dispose();
+	}
+
+	[Fact]
 	public void NotAList_IsRefused()
 	{
 		C1FlexGrid g = OnForm();

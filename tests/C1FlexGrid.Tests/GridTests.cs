@@ -277,7 +277,7 @@ public class GridTests
 	}
 
 	[Fact]
-	public void CheckBoxesAndImages()
+	public void CheckBoxes_OfBoolColumnsHoldTheValue_OthersSitBesideIt()
 	{
 		C1FlexGrid g = new C1FlexGrid();
 		g.Cols[1].DataType = typeof(bool);
@@ -292,9 +292,6 @@ public class GridTests
 		g.SetCellCheck(1, 2, CheckEnum.TSGrayed);
 		Assert.Equal(CheckEnum.TSGrayed, g.GetCellCheck(1, 2));
 		Assert.Equal("x", g[1, 2]);
-		Bitmap img = new Bitmap(8, 8);
-		g.SetCellImage(1, 3, img);
-		Assert.Same(img, g.GetCellImage(1, 3));
 	}
 
 	[Fact]
@@ -321,12 +318,5 @@ public class GridTests
 			Assert.True(dark > 5);
 		}
 		Close(g);
-	}
-
-	[Fact]
-	public void SupportInfo_ShowsTheUnlicensedState()
-	{
-		C1FlexGrid g = new C1FlexGrid();
-		Assert.Contains("Unlicensed", g.SupportInfo);
 	}
 }

@@ -7,6 +7,9 @@ using System.Windows.Forms;
 using C1.Win.C1FlexGrid;
 using Xunit;
 
+// forms and text drawing under Mono are not safe across threads
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 // A grid on a shown form, driven through the control's own key and mouse handlers.
 class UserGrid : C1FlexGrid
 {

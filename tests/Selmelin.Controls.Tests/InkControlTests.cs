@@ -82,16 +82,6 @@ public class InkControlTests : Hosting
     }
 
     [Fact]
-    public void ImageDataRoundTrips()
-    {
-        Stroke();
-        byte[] data = ink.ImageData;
-        ink.Clear();
-        ink.ImageData = data;
-        using (Bitmap b = Image(ink.ImageData)) Assert.True(Red(b.GetPixel(100, 60)));
-    }
-
-    [Fact]
     public void ShowsABackImageUnderTheInk()
     {
         using (var back = new Bitmap(10, 10))

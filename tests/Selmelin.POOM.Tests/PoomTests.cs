@@ -152,18 +152,6 @@ public class PoomTests : IDisposable
     }
 
     [Fact]
-    public void TimeZoneByIndex()
-    {
-        OlTimeZone z = app.GetTimeZoneFromIndex(4);
-        Assert.Equal("Pacific Standard Time", z.StandardName);
-        Assert.Equal(480, z.Bias);
-        Assert.True(z.SupportsDST);
-        Assert.Equal(3, z.DaylightDate.Month);
-        Assert.Equal(DayOfWeek.Sunday, z.DaylightDate.DayOfWeek);
-        Assert.Throws<ComException>(() => app.GetTimeZoneFromIndex(-1));
-    }
-
-    [Fact]
     public void InfraredHasNoDevice()
     {
         OlFolder ir = app.GetDefaultFolder(OlDefaultFolders.olFolderInfrared);

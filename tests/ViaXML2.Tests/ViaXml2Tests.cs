@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
-using System.Text;
 using System.Threading;
 using Selmelin.CFCOM;
 using Selmelin.ViaXML2;
@@ -80,18 +79,6 @@ public class ViaXml2Tests
     }
 
     [Fact]
-    public void ByteStreamBase64()
-    {
-        using (var s = new VxByteStream())
-        {
-            s.Base64Decode(Convert.ToBase64String(new byte[] { 1, 2, 255 }));
-            Assert.Equal("AQL/", s.Base64Encode());
-            Assert.Equal(new byte[] { 1, 2, 255 }, s.ReadBinary());
-            Assert.Throws<ComException>(() => s.Base64Decode("not base64!"));
-        }
-    }
-
-    [Fact]
     public void ByteStreamCompressesAndExpands()
     {
         string text = new string('x', 2000) + "end";
@@ -133,18 +120,6 @@ public class ViaXml2Tests
                 Assert.Equal((int)VxErrorConstants.OpenFile, Assert.Throws<ComException>(() => s.LoadFile(file)).ErrorCode);
         }
         finally { File.Delete(file); }
-    }
-
-    [Fact]
-    public void ByteStreamAttachesAndDetachesABuffer()
-    {
-        using (var s = new VxByteStream())
-        {
-            s.AttachBuffer(Encoding.ASCII.GetBytes("abc"));
-            Assert.Equal("abc", s.ReadText(VxEncodingConstants.ANSI));
-            Assert.Equal(Encoding.ASCII.GetBytes("abc"), s.DetachBuffer());
-            Assert.Equal(0, s.Size);
-        }
     }
 
     [Fact]

@@ -280,6 +280,9 @@ namespace C1.Win.C1Chart
 		#region layout and drawing
 		int TickOut(TickMarksEnum t, int len) { return (t == TickMarksEnum.Outside || t == TickMarksEnum.Cross) ? len : 0; }
 
+		/// <summary>How far the annotations stand from the plot: the axis line, the outer ticks and a gap.</summary>
+		int AnnoOffset { get { return Math.Max(m_thickness, 1) + Math.Max(TickOut(m_tickMajor, TickMajorLength), TickOut(m_tickMinor, TickMinorLength)) + Gap; } }
+
 		SizeF MaxAnnoSize(Graphics g)
 		{
 			SizeF m = SizeF.Empty;
@@ -307,8 +310,7 @@ namespace C1.Win.C1Chart
 			if (!m_visible) return 0;
 			calculateParameters(g);
 			SizeF a = MaxAnnoSize(g), t = TitleSize(g);
-			int e = Math.Max(m_thickness, 1) + Math.Max(TickOut(m_tickMajor, TickMajorLength), TickOut(m_tickMinor, TickMinorLength)) + Gap;
-			e += (int)Math.Ceiling(isVertical ? a.Width : a.Height) + Gap;
+			int e = AnnoOffset + (int)Math.Ceiling(isVertical ? a.Width : a.Height) + Gap;
 			if (t.Width > 0) e += (int)Math.Ceiling(isVertical ? t.Width : t.Height) + Gap;
 			return e;
 		}
@@ -372,7 +374,7 @@ namespace C1.Win.C1Chart
 				}
 				DrawTicks(g, thin, plot, basePos, sign, m_tickMinor, TickMinorLength, TickValues(false));
 				DrawTicks(g, thin, plot, basePos, sign, m_tickMajor, TickMajorLength, TickValues(true));
-				int off = Math.Max(m_thickness, 1) + Math.Max(TickOut(m_tickMajor, TickMajorLength), TickOut(m_tickMinor, TickMinorLength)) + Gap;
+				int off = AnnoOffset;
 				SizeF amax = MaxAnnoSize(g);
 				if (m_tickLabels != TickLabelsEnum.None)
 				{

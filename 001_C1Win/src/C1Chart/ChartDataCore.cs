@@ -97,6 +97,14 @@ namespace C1.Win.C1Chart
 		public Color Color { get { return m_color; } set { m_color = value; NotifyChanges(); } }
 		public int Size { get { return m_size; } set { m_size = Math.Max(value, 0); NotifyChanges(); } }
 
+		/// <summary>Draws this symbol at each of pts that is a point.</summary>
+		internal void Draw(Graphics g, params Point[] pts)
+		{
+			baseSymbolDraw sd = new baseSymbolDraw((C1.Win.C1ChartBase.SymbolShapeEnum)m_shape, m_color, m_size);
+			foreach (Point p in pts) if (PointD.isPoint(p)) sd.Draw(g, p);
+			sd.Dispose();
+		}
+
 		public override string ToString() { return m_shape + "," + m_color.Name + "," + m_size; }
 	}
 	#endregion

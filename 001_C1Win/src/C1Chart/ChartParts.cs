@@ -176,13 +176,7 @@ namespace C1.Win.C1Chart
 			Size content = Horizontal ? new Size(Math.Max(sumW, titleW), titleH + lineH) : new Size(Math.Max(maxW, titleW), titleH + lineH * widths.Length);
 			m_size = (m_sizeDefault.Width >= 0 && m_sizeDefault.Height >= 0) ? m_sizeDefault : new Size(content.Width + 2 * border, content.Height + 2 * border);
 			if (m_locationDefault.X >= 0 && m_locationDefault.Y >= 0) m_location = m_locationDefault;
-			else switch (m_compass)
-			{
-				case C1.Win.C1ChartBase.CompassEnum.North: m_location = new Point(r.X + (r.Width - m_size.Width) / 2, r.Y); break;
-				case C1.Win.C1ChartBase.CompassEnum.South: m_location = new Point(r.X + (r.Width - m_size.Width) / 2, r.Bottom - m_size.Height); break;
-				case C1.Win.C1ChartBase.CompassEnum.West: m_location = new Point(r.X, r.Y + (r.Height - m_size.Height) / 2); break;
-				default: m_location = new Point(r.Right - m_size.Width, r.Y + (r.Height - m_size.Height) / 2); break;
-			}
+			else PlaceAt(m_compass, r);
 			int x = m_location.X + border, y = m_location.Y + border + titleH;
 			for (int i = 0; i < widths.Length; i++)
 			{
@@ -193,17 +187,7 @@ namespace C1.Win.C1Chart
 		}
 
 		/// <summary>What is left of r once the legend took its side.</summary>
-		internal Rectangle Remaining(Rectangle r)
-		{
-			if (!Shown || (m_locationDefault.X >= 0 && m_locationDefault.Y >= 0)) return r;
-			switch (m_compass)
-			{
-				case C1.Win.C1ChartBase.CompassEnum.North: return Rectangle.FromLTRB(r.Left, Math.Min(m_location.Y + m_size.Height, r.Bottom), r.Right, r.Bottom);
-				case C1.Win.C1ChartBase.CompassEnum.South: return Rectangle.FromLTRB(r.Left, r.Top, r.Right, Math.Max(m_location.Y, r.Top));
-				case C1.Win.C1ChartBase.CompassEnum.West: return Rectangle.FromLTRB(Math.Min(m_location.X + m_size.Width, r.Right), r.Top, r.Right, r.Bottom);
-				default: return Rectangle.FromLTRB(r.Left, r.Top, Math.Max(m_location.X, r.Left), r.Bottom);
-			}
-		}
+		internal Rectangle Remaining(Rectangle r) { return Remaining(m_compass, r, Shown); }
 
 		public override void Draw(Graphics g, Rectangle r)
 		{
@@ -222,10 +206,7 @@ namespace C1.Win.C1Chart
 					int cy = e.Rect.Y + e.Rect.Height / 2;
 					using (Pen p = e.S.LineStyle._createPen())
 						if (p != null) g.DrawLine(p, e.Rect.X + Pad, cy, e.Rect.X + Pad + Sample, cy);
-					ChartSymbolStyle ss = e.S.SymbolStyle;
-					baseSymbolDraw sd = new baseSymbolDraw((C1.Win.C1ChartBase.SymbolShapeEnum)ss.Shape, ss.Color, ss.Size);
-					sd.Draw(g, new Point(e.Rect.X + Pad + Sample / 2, cy));
-					sd.Dispose();
+					e.S.SymbolStyle.Draw(g, new Point(e.Rect.X + Pad + Sample / 2, cy));
 					using (StringFormat sf = new StringFormat()) { sf.LineAlignment = StringAlignment.Center; g.DrawString(e.S.Label, f, br, new RectangleF(e.Rect.X + Sample + Pad * 3, e.Rect.Y, e.Rect.Width - Sample - Pad * 3, e.Rect.Height), sf); }
 				}
 			}

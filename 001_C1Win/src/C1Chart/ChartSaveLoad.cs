@@ -55,7 +55,6 @@ namespace C1.Win.C1Chart
 			ser.AllValues = true;
 			XmlTextWriter w;
 			ser.Serialize(s, new Chart2DPropBag(chart, true), null, out w);
-			w.Flush();
 		}
 
 		internal static void Load(C1Chart chart, Stream s)

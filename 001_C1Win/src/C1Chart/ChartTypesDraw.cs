@@ -87,13 +87,15 @@ namespace C1.Win.C1Chart
 		#endregion
 
 		#region area kind, 3D walls
-		/// <summary>The chart type that shapes the plot area: the first group with series.</summary>
-		internal static Chart2DTypeEnum AreaKind(C1Chart c)
+		/// <summary>The group that shapes the plot area: the first group with series (else the first).</summary>
+		static ChartGroup AreaGroup(C1Chart c)
 		{
 			ChartGroups gs = c.ChartGroups;
-			for (int i = 0; i < gs.Count; i++) if (gs[i].ChartData.SeriesList.Count > 0) return gs[i].ChartType;
-			return gs[0].ChartType;
+			for (int i = 0; i < gs.Count; i++) if (gs[i].ChartData.SeriesList.Count > 0) return gs[i];
+			return gs[0];
 		}
+
+		static Chart2DTypeEnum AreaKind(C1Chart c) { return AreaGroup(c).ChartType; }
 
 		internal static bool IsCircular(C1Chart c) { Chart2DTypeEnum k = AreaKind(c); return k == Chart2DTypeEnum.Polar || k == Chart2DTypeEnum.Radar; }
 		internal static bool IsCartesian(C1Chart c) { return !IsCircular(c) && AreaKind(c) != Chart2DTypeEnum.Pie; }
@@ -421,10 +423,7 @@ namespace C1.Win.C1Chart
 							for (int i = 0; i + 1 < ps.Length; i++)
 								if (PointD.isPoint(ps[i]) && PointD.isPoint(ps[i + 1])) g.DrawLine(pen, ps[i], ps[i + 1]);
 					}
-				ChartSymbolStyle ss = s.SymbolStyle;
-				baseSymbolDraw sd = new baseSymbolDraw((C1.Win.C1ChartBase.SymbolShapeEnum)ss.Shape, ss.Color, ss.Size);
-				foreach (Point p in ps) if (PointD.isPoint(p)) sd.Draw(g, p);
-				sd.Dispose();
+				s.SymbolStyle.Draw(g, ps);
 			}
 		}
 
@@ -461,8 +460,7 @@ namespace C1.Win.C1Chart
 		{
 			C1Chart chart = area.Chart;
 			if (!IsCircular(chart)) return;
-			ChartGroups gs = chart.ChartGroups;
-			ChartGroup cg = gs[0].ChartData.SeriesList.Count > 0 ? gs[0] : gs[1];
+			ChartGroup cg = AreaGroup(chart);
 			bool radar = cg.ChartType == Chart2DTypeEnum.Radar;
 			Circular cs = Settings(cg);
 			ChartAxis ax = area.AxisX, ay = area.AxisY;

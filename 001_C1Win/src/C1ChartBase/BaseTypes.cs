@@ -234,6 +234,31 @@ namespace C1.Win.C1ChartBase
 		{
 			if (m_visible && m_ChartStyle != null) m_ChartStyle.Draw(g, Bounds, m_text, null);
 		}
+
+		/// <summary>Places this box (of its size) against side c of r, centred along it.</summary>
+		internal void PlaceAt(CompassEnum c, Rectangle r)
+		{
+			switch (c)
+			{
+				case CompassEnum.North: m_location = new Point(r.X + (r.Width - m_size.Width) / 2, r.Y); break;
+				case CompassEnum.South: m_location = new Point(r.X + (r.Width - m_size.Width) / 2, r.Bottom - m_size.Height); break;
+				case CompassEnum.East: m_location = new Point(r.Right - m_size.Width, r.Y + (r.Height - m_size.Height) / 2); break;
+				default: m_location = new Point(r.X, r.Y + (r.Height - m_size.Height) / 2); break;
+			}
+		}
+
+		/// <summary>What is left of r once this box took side c; all of r when it is not shown or is placed by hand.</summary>
+		internal Rectangle Remaining(CompassEnum c, Rectangle r, bool shown)
+		{
+			if (!shown || (m_locationDefault.X >= 0 && m_locationDefault.Y >= 0)) return r;
+			switch (c)
+			{
+				case CompassEnum.North: return Rectangle.FromLTRB(r.Left, Math.Min(m_location.Y + m_size.Height, r.Bottom), r.Right, r.Bottom);
+				case CompassEnum.South: return Rectangle.FromLTRB(r.Left, r.Top, r.Right, Math.Max(m_location.Y, r.Top));
+				case CompassEnum.East: return Rectangle.FromLTRB(r.Left, r.Top, Math.Max(m_location.X, r.Left), r.Bottom);
+				default: return Rectangle.FromLTRB(Math.Min(m_location.X + m_size.Width, r.Right), r.Top, r.Right, r.Bottom);
+			}
+		}
 	}
 
 	/// <summary>A header or footer: a text placed at one side of the chart (Compass).</summary>
@@ -256,28 +281,12 @@ namespace C1.Win.C1ChartBase
 				m_size = GetContentSize(g, Size.Empty);
 				if (horz && m_size.Width > r.Width) m_size = GetContentSize(g, new Size(r.Width, 0));
 			}
-			if (m_locationDefault.X >= 0 && m_locationDefault.Y >= 0) { m_location = m_locationDefault; return; }
-			switch (m_compass)
-			{
-				case CompassEnum.North: m_location = new Point(r.X + (r.Width - m_size.Width) / 2, r.Y); break;
-				case CompassEnum.South: m_location = new Point(r.X + (r.Width - m_size.Width) / 2, r.Bottom - m_size.Height); break;
-				case CompassEnum.East: m_location = new Point(r.Right - m_size.Width, r.Y + (r.Height - m_size.Height) / 2); break;
-				default: m_location = new Point(r.X, r.Y + (r.Height - m_size.Height) / 2); break;
-			}
+			if (m_locationDefault.X >= 0 && m_locationDefault.Y >= 0) m_location = m_locationDefault;
+			else PlaceAt(m_compass, r);
 		}
 
 		/// <summary>What is left of r once this title took its side.</summary>
-		internal Rectangle Remaining(Rectangle r)
-		{
-			if (!Shown || (m_locationDefault.X >= 0 && m_locationDefault.Y >= 0)) return r;
-			switch (m_compass)
-			{
-				case CompassEnum.North: return Rectangle.FromLTRB(r.Left, Math.Min(m_location.Y + m_size.Height, r.Bottom), r.Right, r.Bottom);
-				case CompassEnum.South: return Rectangle.FromLTRB(r.Left, r.Top, r.Right, Math.Max(m_location.Y, r.Top));
-				case CompassEnum.East: return Rectangle.FromLTRB(r.Left, r.Top, Math.Max(m_location.X, r.Left), r.Bottom);
-				default: return Rectangle.FromLTRB(Math.Min(m_location.X + m_size.Width, r.Right), r.Top, r.Right, r.Bottom);
-			}
-		}
+		internal Rectangle Remaining(Rectangle r) { return Remaining(m_compass, r, Shown); }
 
 		public override void Draw(Graphics g, Rectangle r)
 		{

@@ -38,7 +38,7 @@ namespace C1.Win.C1ChartBase
 			w.Indentation = Indentation;
 			w.WriteStartDocument();
 			w.WriteStartElement(o.GetType().Name);
-			WriteContent(w, o, null);
+			WriteContent(w, o);
 			w.WriteEndElement();
 			w.WriteEndDocument();
 			w.Flush();
@@ -133,14 +133,14 @@ namespace C1.Win.C1ChartBase
 		#endregion
 
 		#region writing and reading
-		void WriteContent(XmlWriter w, object o, PropertyInfo owner)
+		void WriteContent(XmlWriter w, object o)
 		{
 			if (o is IList)
 			{
 				foreach (object item in (IList)o)
 				{
 					w.WriteStartElement(item.GetType().Name);
-					WriteContent(w, item, null);
+					WriteContent(w, item);
 					w.WriteEndElement();
 				}
 				return;
@@ -164,7 +164,7 @@ namespace C1.Win.C1ChartBase
 				if (v == null || (IsSimple(p.PropertyType) && Attr(p, typeof(XmlAttributeAttribute)) != null)) continue;
 				w.WriteStartElement(p.Name);
 				if (IsSimple(p.PropertyType)) w.WriteString(ToText(v));
-				else WriteContent(w, v, p);
+				else WriteContent(w, v);
 				w.WriteEndElement();
 			}
 		}

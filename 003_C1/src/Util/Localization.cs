@@ -7,10 +7,8 @@ namespace C1.Util.Localization
 	[AttributeUsage(AttributeTargets.All)]
 	internal class C1DescriptionAttribute : DescriptionAttribute
 	{
-		internal readonly string Key;
 		public C1DescriptionAttribute(string key, string text) : base(text)
 		{
-			Key = key;
 		}
 	}
 

@@ -20,6 +20,11 @@ namespace ComHost.Servers
             adErrInvalidArgument = unchecked((int)0x800A0BB9);
         public const int adEditNone = 0, adEditInProgress = 1, adEditAdd = 2, adCmdTable = 2, adCmdTableDirect = 512;
 
+        public static Fault ItemNotFound()
+        {
+            return new Fault(adErrItemNotFound, "Item cannot be found in the collection corresponding to the requested name or ordinal.");
+        }
+
         public static Fault NoCurrentRecord()
         {
             return new Fault(adErrNoCurrentRecord, "Either BOF or EOF is True, or the current record has been deleted. Requested operation requires a current record.");
@@ -82,7 +87,7 @@ namespace ComHost.Servers
 
         public void Close()
         {
-            if (Db == null) throw new Fault(Ado.adErrObjectClosed, "Operation is not allowed when the object is closed.");
+            Need();
             if (Transaction != null) Transaction.Rollback();
             Transaction = null;
             Db.Dispose();
@@ -170,7 +175,7 @@ namespace ComHost.Servers
         public int Count { get { return list.Count; } }
         public Error Item(int index)
         {
-            if (index < 0 || index >= list.Count) throw new Fault(Ado.adErrItemNotFound, "Item cannot be found in the collection corresponding to the requested name or ordinal.");
+            if (index < 0 || index >= list.Count) throw Ado.ItemNotFound();
             return list[index];
         }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
@@ -197,7 +202,7 @@ namespace ComHost.Servers
         {
             Property p = index is string ? list.FirstOrDefault(x => string.Equals(x.Name, (string)index, StringComparison.OrdinalIgnoreCase))
                 : Convert.ToInt32(index) >= 0 && Convert.ToInt32(index) < list.Length ? list[Convert.ToInt32(index)] : null;
-            if (p == null) throw new Fault(Ado.adErrItemNotFound, "Item cannot be found in the collection corresponding to the requested name or ordinal.");
+            if (p == null) throw Ado.ItemNotFound();
             return p;
         }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
@@ -232,7 +237,7 @@ namespace ComHost.Servers
         public Field Item(object index)
         {
             int i = index is string ? Array.FindIndex(rs.Columns, c => string.Equals(c.Name, (string)index, StringComparison.OrdinalIgnoreCase)) : Convert.ToInt32(index);
-            if (i < 0 || i >= rs.Columns.Length) throw new Fault(Ado.adErrItemNotFound, "Item cannot be found in the collection corresponding to the requested name or ordinal.");
+            if (i < 0 || i >= rs.Columns.Length) throw Ado.ItemNotFound();
             return new Field(rs, i);
         }
         public IEnumerator GetEnumerator() { return Enumerable.Range(0, Count).Select(i => new Field(rs, i)).GetEnumerator(); }
@@ -405,7 +410,7 @@ namespace ComHost.Servers
         object Get(object[] values, string name)
         {
             int i = Array.FindIndex(Columns, c => string.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase));
-            if (i < 0) throw new Fault(Ado.adErrItemNotFound, "Item cannot be found in the collection corresponding to the requested name or ordinal.");
+            if (i < 0) throw Ado.ItemNotFound();
             return values[i];
         }
 
@@ -530,7 +535,7 @@ namespace ComHost.Servers
             int[] cols = fields == null || fields == Type.Missing ? Enumerable.Range(0, Columns.Length).ToArray()
                 : (fields is Array ? ((Array)fields).Cast<object>() : new[] { fields })
                     .Select(f => f is string ? Array.FindIndex(Columns, c => string.Equals(c.Name, (string)f, StringComparison.OrdinalIgnoreCase)) : Convert.ToInt32(f)).ToArray();
-            if (cols.Any(c => c < 0 || c >= Columns.Length)) throw new Fault(Ado.adErrItemNotFound, "Item cannot be found in the collection corresponding to the requested name or ordinal.");
+            if (cols.Any(c => c < 0 || c >= Columns.Length)) throw Ado.ItemNotFound();
             var taken = view.Skip(Math.Max(pos, 0)).Where(r => !r.Deleted).Take(rows < 0 ? int.MaxValue : rows).ToList();
             var result = new object[cols.Length, taken.Count];
             for (int r = 0; r < taken.Count; r++)
@@ -539,11 +544,16 @@ namespace ComHost.Servers
             return result;
         }
 
+        void Writable()
+        {
+            if (Table == null || LockType == 1) throw new Fault(Ado.adErrIllegalOperation, "The operation requested by the application is not allowed in this context.");
+        }
+
         internal object[] Buffer() { return buffer ?? Current.Values; }
 
         internal object[] Edit()
         {
-            if (Table == null || LockType == 1) throw new Fault(Ado.adErrIllegalOperation, "The operation requested by the application is not allowed in this context.");
+            Writable();
             if (buffer == null) { buffer = (object[])Current.Values.Clone(); editMode = Ado.adEditInProgress; }
             return buffer;
         }
@@ -552,7 +562,7 @@ namespace ComHost.Servers
         {
             Check();
             Settle();
-            if (Table == null || LockType == 1) throw new Fault(Ado.adErrIllegalOperation, "The operation requested by the application is not allowed in this context.");
+            Writable();
             var row = new Row { Values = Columns.Select(c => (object)DBNull.Value).ToArray(), Mark = ++mark };
             view.Add(row);
             pos = view.Count - 1;
@@ -612,7 +622,7 @@ namespace ComHost.Servers
         public void Delete([Optional] object affectRecords)
         {
             Row row = Current;
-            if (Table == null || LockType == 1) throw new Fault(Ado.adErrIllegalOperation, "The operation requested by the application is not allowed in this context.");
+            Writable();
             connection.Guard(() => { using (var cmd = connection.Command("DELETE FROM [" + Table + "] WHERE rowid = @p0", row.RowId)) return cmd.ExecuteNonQuery(); });
             row.Deleted = true;
             buffer = null;

@@ -70,7 +70,7 @@ namespace ComHost.Servers
 
         public int PlayState { get; private set; } = Closed;
         public int OpenState { get; private set; } = NsClosed;
-        public int ReadyState { get; private set; } = ReadyComplete;
+        public int ReadyState { get; } = ReadyComplete;
         public int ErrorCode { get; private set; }
         public string ErrorDescription { get; private set; } = "";
         public bool HasError { get { return ErrorCode != 0; } }

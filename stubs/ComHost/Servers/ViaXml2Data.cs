@@ -14,6 +14,8 @@ using System.Security;
 using System.Text;
 using System.Threading;
 
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ViaXML2.Tests")]
+
 namespace ComHost.Servers
 {
     /// <summary>The component's error codes (025's VxErrorConstants), its licence check and text encodings.</summary>
@@ -32,10 +34,10 @@ namespace ComHost.Servers
         static int open;
 
         /// <summary>
-        /// Opens the licence gate until the returned object is disposed. Only a test calls this, around
-        /// its own run; the program, settings and examples never do, and no key opens the gate.
+        /// Opens the licence gate until the returned object is disposed. Only the tests' assembly can
+        /// call this, around its own run; no key opens the gate.
         /// </summary>
-        public static IDisposable OpenGateForTest()
+        internal static IDisposable OpenGateForTest()
         {
             Interlocked.Increment(ref open);
             return new Gate();

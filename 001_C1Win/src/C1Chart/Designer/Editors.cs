@@ -125,7 +125,7 @@ namespace C1.Win.C1Chart.Designer
 	public class Chart2dDataEditor : Form
 	{
 		readonly DataGridView m_grid = new DataGridView();
-		object m_data;
+		editorColumn[] m_data;
 
 		public Chart2dDataEditor()
 		{
@@ -142,17 +142,15 @@ namespace C1.Win.C1Chart.Designer
 			ok.Click += delegate { Store(); };
 		}
 
-		editorColumn[] Columns { get { return m_data is editorColumn ? new editorColumn[] { (editorColumn)m_data } : (editorColumn[])m_data; } }
-
-		/// <summary>The edited column (editorColumn) or columns (editorColumn[]).</summary>
-		public object editorColumnData
+		/// <summary>The edited columns.</summary>
+		public editorColumn[] editorColumnData
 		{
 			get { return m_data; }
 			set
 			{
 				m_data = value;
 				m_grid.Columns.Clear(); m_grid.Rows.Clear();
-				editorColumn[] cols = Columns;
+				editorColumn[] cols = value;
 				if (cols == null) return;
 				int rows = 0;
 				foreach (editorColumn c in cols) { m_grid.Columns.Add(c.Name, c.Name); rows = Math.Max(rows, c.DataArray.Length); }
@@ -171,7 +169,7 @@ namespace C1.Win.C1Chart.Designer
 
 		void Store()
 		{
-			editorColumn[] cols = Columns;
+			editorColumn[] cols = m_data;
 			if (cols == null) return;
 			int rows = m_grid.Rows.Count - (m_grid.AllowUserToAddRows ? 1 : 0);
 			for (int c = 0; c < cols.Length; c++)

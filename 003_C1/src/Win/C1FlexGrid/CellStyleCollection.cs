@@ -51,15 +51,6 @@ namespace C1.Win.C1FlexGrid
 		{
 			get { return new CellStyle(_builtIn[(int)style]); }
 		}
-		/// <summary>The style of that name, or null.</summary>
-		public CellStyle this[string name]
-		{
-			get
-			{
-				Style s = _context.Find(name);
-				return s == null ? null : new CellStyle(s);
-			}
-		}
 		public CellStyle Normal
 		{
 			get { return this[CellStyleEnum.Normal]; }

@@ -199,7 +199,7 @@ namespace C1.Win.C1FlexGrid
 			if (cell != null && cell.Check != CheckEnum.None)
 				return cell.Check;
 			if (ShowValueAsCheck(row, col))
-				return cell != null && cell.Data is bool && (bool)cell.Data ? CheckEnum.Checked : CheckEnum.Unchecked;
+				return true.Equals(GetData(row, col)) ? CheckEnum.Checked : CheckEnum.Unchecked;
 			return CheckEnum.None;
 		}
 		/// <summary>Sets the check box; a bool cell stores it as its value.</summary>

@@ -42,7 +42,7 @@ namespace C1.Win.C1FlexGrid
 		int EdgeAt(RowColCollection coll, int pos, bool cols)
 		{
 			int frz = coll.Fixed + coll.Frozen, scroll = cols ? _grid.ScrollPosition.X : _grid.ScrollPosition.Y;
-			int start = frz > 0 && frz <= coll.Count ? coll[frz - 1].End : 0, found = -1;
+			int start = FrozenEdge(coll), found = -1;
 			for (int i = 0; i < coll.Count; i++)
 			{
 				if (coll[i].SizeDisplay == 0) continue;

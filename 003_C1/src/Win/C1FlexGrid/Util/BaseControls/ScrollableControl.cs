@@ -16,7 +16,6 @@ namespace C1.Win.C1FlexGrid.Util.BaseControls
 		VScrollBar _vsb = new VScrollBar();
 		Size _scrollSize;
 		bool _showHorz, _showVert;
-		bool _redraw = true;
 
 		public ScrollableControl()
 		{
@@ -36,13 +35,6 @@ namespace C1.Win.C1FlexGrid.Util.BaseControls
 
 		internal ScrollBar ScrollBarHorz { get { return _hsb; } }
 		internal ScrollBar ScrollBarVert { get { return _vsb; } }
-
-		/// <summary>Whether the control paints; turning it back on repaints.</summary>
-		public bool Redraw
-		{
-			get { return _redraw; }
-			set { _redraw = value; if (value) Invalidate(); }
-		}
 
 		// which bars the content needs in the current client size
 		void NeedBars(out bool horz, out bool vert)

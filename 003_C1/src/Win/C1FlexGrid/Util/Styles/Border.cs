@@ -122,7 +122,7 @@ namespace C1.Win.C1FlexGrid.Util.Styles
 		}
 	}
 
-	/// <summary>An outer border with inner borders inside it; the insets add up.</summary>
+	/// <summary>An outer border with an inner one inside it; the insets add up.</summary>
 	internal class BorderCompound : Border
 	{
 		internal Border _outer = new BorderEmpty();
@@ -130,21 +130,13 @@ namespace C1.Win.C1FlexGrid.Util.Styles
 
 		public void AddInner(Border inner)
 		{
-			_inner = _inner == null ? inner : Nest(_inner, inner);
+			_inner = inner;
 			Margins o = _outer.GetInsets(), i = _inner.GetInsets();
 			_insets = new Margins(o.Left + i.Left, o.Right + i.Right, o.Top + i.Top, o.Bottom + i.Bottom);
-		}
-		static Border Nest(Border outer, Border inner)
-		{
-			BorderCompound c = new BorderCompound();
-			c._outer = outer;
-			c.AddInner(inner);
-			return c;
 		}
 		public override void Render(Graphics g, Rectangle r)
 		{
 			_outer.Render(g, r);
-			if (_inner == null) return;
 			Margins o = _outer.GetInsets();
 			r = new Rectangle(r.X + o.Left, r.Y + o.Top, r.Width - o.Left - o.Right, r.Height - o.Top - o.Bottom);
 			_inner.Render(g, r);
