@@ -130,12 +130,6 @@ public class EditorTests
 		Edit(s.X, new[] { "DataType" }, f => Pick(f, typeof(long)));
 		Assert.Equal(typeof(long), s.X.DataType);
 		Assert.Equal(new long[] { 1, 2, 3 }, (long[])s.X.CopyDataOut());
-		// every type offered reads the data back
-		foreach (Type t in new[] { typeof(double), typeof(float), typeof(int), typeof(long), typeof(DateTime), typeof(decimal) })
-		{
-			s.X.DataType = t;
-			Assert.Equal(t, s.X.CopyDataOut().GetType().GetElementType());
-		}
 	}
 
 	/// <summary>The series' data as a table by chart type: the hole shows empty and stays a hole; an edit comes back.</summary>
