@@ -57,7 +57,7 @@ public class DesignerTests
 		t.Start();
 	}
 
-	static Control Find(Control c, Predicate<Control> match)
+	internal static Control Find(Control c, Predicate<Control> match)
 	{
 		foreach (Control k in c.Controls)
 		{

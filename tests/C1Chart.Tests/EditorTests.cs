@@ -21,16 +21,7 @@ public class EditorTests
 		return c;
 	}
 
-	static Control Find(Control c, Predicate<Control> match)
-	{
-		foreach (Control k in c.Controls)
-		{
-			if (match(k)) return k;
-			Control r = Find(k, match);
-			if (r != null) return r;
-		}
-		return null;
-	}
+	static Control Find(Control c, Predicate<Control> match) { return DesignerTests.Find(c, match); }
 
 	static Button ButtonOf(Control f, string text) { return (Button)Find(f, c => c is Button && c.Text == text); }
 
