@@ -13,7 +13,7 @@ namespace ComHost
     public static class Bridge
     {
         [UnmanagedFunctionPointer(CallingConvention.Cdecl)]
-        delegate IntPtr Slot(IntPtr a, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f);
+        internal delegate IntPtr Slot(IntPtr a, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f);
 
         const int S_OK = 0, E_FAIL = unchecked((int)0x80004005);
         internal const ushort VT_EMPTY = 0, VT_NULL = 1, VT_I2 = 2, VT_I4 = 3, VT_R4 = 4, VT_R8 = 5, VT_CY = 6, VT_DATE = 7,
@@ -27,27 +27,33 @@ namespace ComHost
         {
             slots = new Slot[]
             {
-                null, CreateVariant, Free, UpdateVariant, GetVariant, Dispose, PutElement, GetElement, CreateByName,
+                CreateVariant, Free, UpdateVariant, GetVariant, Dispose, PutElement, GetElement, CreateByName,
                 Invoke, NewEnum, Next, Reset, AddRef, Release, ErrorText, Advise, Unadvise, CreateControl, InterfaceOf,
                 AddLicense, GetCapture, SetFocus, MoveWindow, DestroyWindow
             };
-            for (int i = 1; i < slots.Length && i < count; i++)
-            {
-                Slot inner = slots[i];
-                slots[i] = (a, b, c, d, e, f) =>
-                {
-                    try { return inner(a, b, c, d, e, f); }
-                    catch (Fault x) { return (IntPtr)x.HResult; }
-                    catch (Exception) { return (IntPtr)E_FAIL; }
-                };
-                Marshal.WriteIntPtr(table, i * IntPtr.Size, Marshal.GetFunctionPointerForDelegate(slots[i]));
-            }
-            DocList.Fill(table);
+            Install(table, count, 1, slots, x => (IntPtr)(x is Fault ? ((Fault)x).HResult : E_FAIL));
+            DocList.Fill(table, count);
             Marshal.WriteIntPtr(table, (IntPtr)1);
             // once this domain goes, the native side stops calling in (finalizers still release handles)
             EventHandler stop = (s, e) => Marshal.WriteIntPtr(table, IntPtr.Zero);
             AppDomain.CurrentDomain.DomainUnload += stop;
             AppDomain.CurrentDomain.ProcessExit += stop;
+        }
+
+        /// <summary>Writes list[i] at index first + i of the native table (below count), each wrapped so that
+        /// an exception returns what fail makes of it. The list keeps the wrappers alive.</summary>
+        internal static void Install(IntPtr table, int count, int first, Slot[] list, Func<Exception, IntPtr> fail)
+        {
+            for (int i = 0; i < list.Length && first + i < count; i++)
+            {
+                Slot inner = list[i];
+                list[i] = (a, b, c, d, e, f) =>
+                {
+                    try { return inner(a, b, c, d, e, f); }
+                    catch (Exception x) { return fail(x); }
+                };
+                Marshal.WriteIntPtr(table, (first + i) * IntPtr.Size, Marshal.GetFunctionPointerForDelegate(list[i]));
+            }
         }
 
         static IntPtr Ok(IntPtr outPtr, IntPtr value)

@@ -17,10 +17,7 @@ namespace ComHost
 {
     public static class DocList
     {
-        [UnmanagedFunctionPointer(CallingConvention.Cdecl)]
-        delegate IntPtr Slot(IntPtr a, IntPtr b, IntPtr c, IntPtr d, IntPtr e, IntPtr f);
-
-        static Slot[] slots;
+        static Bridge.Slot[] slots;
         static readonly Dictionary<IntPtr, Control> hosts = new Dictionary<IntPtr, Control>();
         static readonly Dictionary<KeyValuePair<IntPtr, int>, int> longs = new Dictionary<KeyValuePair<IntPtr, int>, int>();
 
@@ -30,19 +27,10 @@ namespace ComHost
         public static readonly Queue<KeyValuePair<string, byte[]>> Infrared = new Queue<KeyValuePair<string, byte[]>>();
 
         /// <summary>Called by Bridge.Fill: writes slots 40-43 into the native table.</summary>
-        internal static void Fill(IntPtr table)
+        internal static void Fill(IntPtr table, int count)
         {
-            slots = new Slot[] { SetWindowPos, SetWindowLong, SetParent, Create };
-            for (int i = 0; i < slots.Length; i++)
-            {
-                Slot inner = slots[i];
-                slots[i] = (a, b, c, d, e, f) =>
-                {
-                    try { return inner(a, b, c, d, e, f); }
-                    catch (Exception) { return IntPtr.Zero; }
-                };
-                Marshal.WriteIntPtr(table, (40 + i) * IntPtr.Size, Marshal.GetFunctionPointerForDelegate(slots[i]));
-            }
+            slots = new Bridge.Slot[] { SetWindowPos, SetWindowLong, SetParent, Create };
+            Bridge.Install(table, count, 40, slots, x => IntPtr.Zero);
         }
 
         /// <summary>The folder on this machine that stands for the device's "\My Documents".</summary>
