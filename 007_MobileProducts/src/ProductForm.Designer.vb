@@ -43,20 +43,20 @@ Partial Public Class ProductForm
         'CreateButton
         '
         Me.CreateButton.Location = New System.Drawing.Point(8, 48)
-        Me.CreateButton.Size = New System.Drawing.Size(112, 20)
+        Me.CreateButton.Size = New System.Drawing.Size(112, 22)
         Me.CreateButton.Text = "Create Database"
         '
         'SynchronizeButton
         '
         Me.SynchronizeButton.Location = New System.Drawing.Point(8, 80)
-        Me.SynchronizeButton.Size = New System.Drawing.Size(122, 20)
+        Me.SynchronizeButton.Size = New System.Drawing.Size(122, 22)
         Me.SynchronizeButton.Text = "Synchronize"
         '
         'UpdateButton
         '
         Me.UpdateButton.Enabled = False
         Me.UpdateButton.Location = New System.Drawing.Point(144, 80)
-        Me.UpdateButton.Size = New System.Drawing.Size(56, 20)
+        Me.UpdateButton.Size = New System.Drawing.Size(56, 22)
         Me.UpdateButton.Text = "Update"
         '
         'ProductName
@@ -73,21 +73,21 @@ Partial Public Class ProductForm
         'FetchButton
         '
         Me.FetchButton.Location = New System.Drawing.Point(8, 184)
-        Me.FetchButton.Size = New System.Drawing.Size(48, 20)
+        Me.FetchButton.Size = New System.Drawing.Size(48, 22)
         Me.FetchButton.Text = "Fetch"
         '
         'NextButton
         '
         Me.NextButton.Enabled = False
         Me.NextButton.Location = New System.Drawing.Point(72, 184)
-        Me.NextButton.Size = New System.Drawing.Size(48, 20)
+        Me.NextButton.Size = New System.Drawing.Size(48, 22)
         Me.NextButton.Text = "Next"
         '
         'FinishButton
         '
         Me.FinishButton.Enabled = False
         Me.FinishButton.Location = New System.Drawing.Point(136, 184)
-        Me.FinishButton.Size = New System.Drawing.Size(48, 20)
+        Me.FinishButton.Size = New System.Drawing.Size(48, 22)
         Me.FinishButton.Text = "Finish"
         '
         'Label2
