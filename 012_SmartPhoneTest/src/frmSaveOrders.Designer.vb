@@ -39,7 +39,7 @@ Partial Class frmSaveOrders
         Me.lblName.Font = New System.Drawing.Font("Tahoma", 11.0!, System.Drawing.FontStyle.Bold)
         Me.lblName.ForeColor = System.Drawing.Color.Gray
         Me.lblName.Location = New System.Drawing.Point(28, 1)
-        Me.lblName.Size = New System.Drawing.Size(120, 22)
+        Me.lblName.Size = New System.Drawing.Size(140, 22)
         Me.lblName.Text = "Product Name:"
         Me.lblProductNameVal.Font = New System.Drawing.Font("Nina", 11.0!, System.Drawing.FontStyle.Regular)
         Me.lblProductNameVal.Location = New System.Drawing.Point(8, 24)
