@@ -8,6 +8,7 @@ for p in 004_PdaData/src/PdaData 029_SnakeScores/src/SnakeScores; do
 done
 run=${ASPNET_RUN:-/tmp/parts-aspnet}
 mkdir -p "$run"
+chmod go+x "$run"  # nginx's workers reach fcgi.sock through it
 sed -e "s|@RUN@|$run|g" -e "s|@PORT@|${PORT:-80}|g" "$root/stubs/AspNetHost/nginx.conf" > "$run/nginx.conf"
 rm -f "$run/fcgi.sock" "$run/nginx.master.pid"
 MONO_IOMAP=all fastcgi-mono-server4 --socket="unix://666@localhost$run/fcgi.sock" \

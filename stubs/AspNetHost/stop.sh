@@ -1,5 +1,5 @@
 #!/bin/sh
-# Stops the site that start.sh started, by its pids.
+# Stand-in for IIS: stops the site that start.sh started, by its pids.
 run=${ASPNET_RUN:-/tmp/parts-aspnet}
 for p in nginx fastcgi; do
   [ -f "$run/$p.pid" ] || continue
