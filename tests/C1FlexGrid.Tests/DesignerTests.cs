@@ -20,7 +20,7 @@ public class DesignerTests
 			if (v.Text.StartsWith("About "))
 				about = v;
 		Assert.NotNull(about);
-		Assert.EndsWith("...", about.Text);
+		Assert.Equal("About C1FlexGrid...", about.Text);
 
 		// close the box as soon as it shows, noting its caption
 		string caption = null;
