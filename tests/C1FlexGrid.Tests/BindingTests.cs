@@ -106,6 +106,25 @@ public class BindingTests
 		g.FindForm().Dispose();
 	}
 
+	public class Pet { public string Name { get; set; } }
+
+	[Fact]
+	public void Sort_ReordersABoundTable_AndAListThatCannotSortStaysAsItIs()
+	{
+		OutlineTests.KeyGrid g = OnForm();
+		g.DataSource = People();
+		g.Sort(SortFlags.Ascending, 2);
+		Assert.Equal("Bob Ann Cid", g[1, 1] + " " + g[2, 1] + " " + g[3, 1]);
+		g.Sort(SortFlags.Descending, 1);
+		Assert.Equal("Cid Bob Ann", g[1, 1] + " " + g[2, 1] + " " + g[3, 1]);
+
+		g.DataSource = new System.Collections.Generic.List<Pet> { new Pet { Name = "Rex" }, new Pet { Name = "Ace" } };
+		g.ClickAt(0, 1);
+		g.Sort(SortFlags.Ascending, 1);
+		Assert.Equal("Rex", g[1, 1]);
+		g.FindForm().Dispose();
+	}
+
 	[Fact]
 	public void SetDataBinding_ToADataSetMember_AndDataMember()
 	{

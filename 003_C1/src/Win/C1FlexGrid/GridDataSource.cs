@@ -155,13 +155,13 @@ namespace C1.Win.C1FlexGrid
 		}
 		/// <summary>
 		/// Sorts the list by the bound columns col1 to col2 (each by its own Sort order with
-		/// UseColSort); a list that sorts by one property only sorts by col2.
+		/// UseColSort); a list that sorts by one property only sorts by col2, one that cannot sort
+		/// stays as it is.
 		/// </summary>
 		internal void Sort(SortFlags order, int col1, int col2)
 		{
 			IBindingList bl = _list as IBindingList;
-			if (bl == null || !bl.SupportsSorting)
-				throw new NotSupportedException("The data source cannot be sorted.");
+			if (bl == null || !bl.SupportsSorting) return;
 			ArrayList sorts = new ArrayList();
 			for (int c = Math.Min(col1, col2); c <= Math.Max(col1, col2); c++)
 			{

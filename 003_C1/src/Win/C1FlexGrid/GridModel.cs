@@ -283,11 +283,17 @@ namespace C1.Win.C1FlexGrid
 		}
 		/// <summary>
 		/// Sorts the rows of a range by its columns, the left one first: each in the order given,
-		/// or with UseColSort in the column's own Sort (a column sorted None is no key).
+		/// or with UseColSort in the column's own Sort (a column sorted None is no key); a bound
+		/// grid has its list sorted by the range's columns.
 		/// </summary>
 		internal void Sort(SortFlags order, CellRange rg)
 		{
 			rg = Bound(rg);
+			if (IsDataBound())
+			{
+				_dataSource.Sort(order, rg.c1, rg.c2);
+				return;
+			}
 			ArrayList keys = new ArrayList();
 			for (int c = rg.c1; c <= rg.c2; c++)
 			{
