@@ -81,6 +81,15 @@ public class EditTests
 		Assert.False(g.StartEditing(2, 2));
 		Assert.True(g.StartEditing(3, 2));
 		g.FinishEditing();
+		// a fixed cell, also when the cursor stays on it
+		g[0, 2] = "Qty";
+		Assert.False(g.StartEditing(0, 2));
+		g.Rows.Count = 1;
+		g.AddItem("\t5");
+		g.Type("z");
+		Assert.Null(g.Editor);
+		Assert.Equal("Qty", g[0, 2]);
+		g.Rows.Count = 10;
 		g.AllowEditing = false;
 		g.Select(3, 2);
 		g.Type("a");

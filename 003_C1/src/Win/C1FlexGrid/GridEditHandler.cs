@@ -26,13 +26,14 @@ namespace C1.Win.C1FlexGrid
 		}
 
 		/// <summary>
-		/// Opens the cell's editor: with a typed character (force false: only a printable one) as
-		/// its text, or with '\r' on the cell's value. On a check box cell a space toggles it.
+		/// Opens the editor of a cell that is not fixed: with a typed character (force false: only a
+		/// printable one) as its text, or with '\r' on the cell's value. On a check box cell a space
+		/// toggles it.
 		/// </summary>
 		internal bool StartEditing(int row, int col, char key, bool force)
 		{
 			if (!force && key < ' ') return false;
-			if (!FinishEditing(false) || !_grid.CanStartEdit(row, col)) return false;
+			if (!FinishEditing(false) || _grid._grid.IsCellFixed(row, col) || !_grid.CanStartEdit(row, col)) return false;
 			if (key == ' ' && _grid.GetCellCheck(row, col) != CheckEnum.None)
 				return ToggleCheck(row, col);
 			EditorTypeEnum type = GetEditorType(row, col);
