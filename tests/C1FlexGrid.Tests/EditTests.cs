@@ -214,6 +214,26 @@ public class EditTests
 	}
 
 	[Fact]
+	public void TheEditor_AlignsItsTextAsTheCellsStyleDoes()
+	{
+		UserGrid g = UserGrid.OnForm(10, 4);
+		g.Select(2, 2);
+		g.Type("4");
+		Assert.Equal(HorizontalAlignment.Right, ((TextBox)g.Editor).TextAlign);
+		g.FinishEditing(true);
+		g.Type("x");
+		Assert.Equal(HorizontalAlignment.Left, ((TextBox)g.Editor).TextAlign);
+		g.FinishEditing(true);
+		CellStyle center = g.Styles.Add("Center");
+		center.TextAlign = TextAlignEnum.CenterCenter;
+		g.SetCellStyle(3, 2, center);
+		g.EditMask = "00-00";
+		Assert.True(g.StartEditing(3, 2));
+		Assert.Equal(HorizontalAlignment.Center, ((MaskedTextBox)g.Editor).TextAlign);
+		g.Close();
+	}
+
+	[Fact]
 	public void CheckBoxes_ToggleByClickOnTheGlyphAndBySpace_UnlessValidateEditCancels()
 	{
 		UserGrid g = UserGrid.OnForm(10, 4);

@@ -74,11 +74,13 @@ namespace C1.Win.C1FlexGrid
 					MaskedTextBox mb = new MaskedTextBox(_grid.EditMask);
 					ed = mb;
 					mb.Text = key >= ' ' ? key.ToString() : text;
+					mb.TextAlign = _grid.GetCellStyleDisplay(row, col).GetEditorAlign(mb.Text);
 				}
 				else
 				{
 					ed = tb = new TextBox();
 					tb.Text = key >= ' ' ? key.ToString() : text;
+					tb.TextAlign = _grid.GetCellStyleDisplay(row, col).GetEditorAlign(tb.Text);
 				}
 				TextBoxBase tbb = (TextBoxBase)ed;
 				tbb.BorderStyle = BorderStyle.None;
