@@ -203,6 +203,7 @@ public class EditTests
 		g.Select(2, 2);
 		g.Type("1");
 		MaskedTextBox mb = Assert.IsType<MaskedTextBox>(g.Editor);
+		Assert.Equal(1, mb.SelectionStart);
 		mb.Text = "123";
 		EditorKey(g, Keys.Enter);
 		Assert.Same(mb, g.Editor);

@@ -84,7 +84,8 @@ namespace C1.Win.C1FlexGrid
 				}
 				TextBoxBase tbb = (TextBoxBase)ed;
 				tbb.BorderStyle = BorderStyle.None;
-				if (key >= ' ') tbb.SelectionStart = tbb.Text.Length; else tbb.SelectAll();
+				// typed: the caret after the typed character (in a mask, its last filled position)
+				if (key >= ' ') tbb.SelectionStart = ed is MaskedTextBox ? ((MaskedTextBox)ed).MaskedTextProvider.LastAssignedPosition + 1 : tbb.Text.Length; else tbb.SelectAll();
 			}
 			Font font = _grid.GetStyleDisplay(row, col).GetAttribute("Font") as Font;
 			if (font != null) ed.Font = font;
