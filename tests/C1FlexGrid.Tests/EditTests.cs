@@ -81,6 +81,15 @@ public class EditTests
 		Assert.False(g.StartEditing(2, 2));
 		Assert.True(g.StartEditing(3, 2));
 		g.FinishEditing();
+		// a fixed cell, also when the cursor stays on it
+		g[0, 2] = "Qty";
+		Assert.False(g.StartEditing(0, 2));
+		g.Rows.Count = 1;
+		g.AddItem("\t5");
+		g.Type("z");
+		Assert.Null(g.Editor);
+		Assert.Equal("Qty", g[0, 2]);
+		g.Rows.Count = 10;
 		g.AllowEditing = false;
 		g.Select(3, 2);
 		g.Type("a");
@@ -194,6 +203,7 @@ public class EditTests
 		g.Select(2, 2);
 		g.Type("1");
 		MaskedTextBox mb = Assert.IsType<MaskedTextBox>(g.Editor);
+		Assert.Equal(1, mb.SelectionStart);
 		mb.Text = "123";
 		EditorKey(g, Keys.Enter);
 		Assert.Same(mb, g.Editor);
@@ -201,6 +211,26 @@ public class EditTests
 		EditorKey(g, Keys.Enter);
 		Assert.Null(g.Editor);
 		Assert.Equal("12-34", g[2, 2]);
+		g.Close();
+	}
+
+	[Fact]
+	public void TheEditor_AlignsItsTextAsTheCellsStyleDoes()
+	{
+		UserGrid g = UserGrid.OnForm(10, 4);
+		g.Select(2, 2);
+		g.Type("4");
+		Assert.Equal(HorizontalAlignment.Right, ((TextBox)g.Editor).TextAlign);
+		g.FinishEditing(true);
+		g.Type("x");
+		Assert.Equal(HorizontalAlignment.Left, ((TextBox)g.Editor).TextAlign);
+		g.FinishEditing(true);
+		CellStyle center = g.Styles.Add("Center");
+		center.TextAlign = TextAlignEnum.CenterCenter;
+		g.SetCellStyle(3, 2, center);
+		g.EditMask = "00-00";
+		Assert.True(g.StartEditing(3, 2));
+		Assert.Equal(HorizontalAlignment.Center, ((MaskedTextBox)g.Editor).TextAlign);
 		g.Close();
 	}
 

@@ -26,13 +26,14 @@ namespace C1.Win.C1FlexGrid
 		}
 
 		/// <summary>
-		/// Opens the cell's editor: with a typed character (force false: only a printable one) as
-		/// its text, or with '\r' on the cell's value. On a check box cell a space toggles it.
+		/// Opens the editor of a cell that is not fixed: with a typed character (force false: only a
+		/// printable one) as its text, or with '\r' on the cell's value. On a check box cell a space
+		/// toggles it.
 		/// </summary>
 		internal bool StartEditing(int row, int col, char key, bool force)
 		{
 			if (!force && key < ' ') return false;
-			if (!FinishEditing(false) || !_grid.CanStartEdit(row, col)) return false;
+			if (!FinishEditing(false) || _grid._grid.IsCellFixed(row, col) || !_grid.CanStartEdit(row, col)) return false;
 			if (key == ' ' && _grid.GetCellCheck(row, col) != CheckEnum.None)
 				return ToggleCheck(row, col);
 			EditorTypeEnum type = GetEditorType(row, col);
@@ -73,15 +74,18 @@ namespace C1.Win.C1FlexGrid
 					MaskedTextBox mb = new MaskedTextBox(_grid.EditMask);
 					ed = mb;
 					mb.Text = key >= ' ' ? key.ToString() : text;
+					mb.TextAlign = _grid.GetCellStyleDisplay(row, col).GetEditorAlign(mb.Text);
 				}
 				else
 				{
 					ed = tb = new TextBox();
 					tb.Text = key >= ' ' ? key.ToString() : text;
+					tb.TextAlign = _grid.GetCellStyleDisplay(row, col).GetEditorAlign(tb.Text);
 				}
 				TextBoxBase tbb = (TextBoxBase)ed;
 				tbb.BorderStyle = BorderStyle.None;
-				if (key >= ' ') tbb.SelectionStart = tbb.Text.Length; else tbb.SelectAll();
+				// typed: the caret after the typed character (in a mask, its last filled position)
+				if (key >= ' ') tbb.SelectionStart = ed is MaskedTextBox ? ((MaskedTextBox)ed).MaskedTextProvider.LastAssignedPosition + 1 : tbb.Text.Length; else tbb.SelectAll();
 			}
 			Font font = _grid.GetStyleDisplay(row, col).GetAttribute("Font") as Font;
 			if (font != null) ed.Font = font;
