@@ -161,6 +161,26 @@ public class ChartTypeTests
 	}
 
 	[Fact]
+	public void PieOtherOffsetShrinksThePiesAfterTheFirst()
+	{
+		C1Chart chart = NewChart(Chart2DTypeEnum.Pie, new double[] { 1, 1 }, new double[] { 3, 3 });
+		Point a0, a1, b0, b1;
+		using (Draw(chart)) { a0 = Pos(chart, 0, 0); a1 = Pos(chart, 1, 0); b0 = Pos(chart, 0, 1); b1 = Pos(chart, 1, 1); }
+		chart.ChartGroups[0].Pie.OtherOffset = 50;
+		using (Bitmap b = Draw(chart))
+		{
+			Assert.Equal(a0, Pos(chart, 0, 0));
+			Assert.Equal(a1, Pos(chart, 1, 0));
+			// the second pie keeps its centre and is half as wide: its slices' points come in halfway
+			Point c = new Point((b0.X + b1.X) / 2, (b0.Y + b1.Y) / 2), n0 = Pos(chart, 0, 1);
+			Assert.InRange(n0.X - c.X, (b0.X - c.X) / 2 - 1, (b0.X - c.X) / 2 + 1);
+			Assert.InRange(n0.Y - c.Y, (b0.Y - c.Y) / 2 - 1, (b0.Y - c.Y) / 2 + 1);
+			Assert.True(Near(b.GetPixel(b1.X, b1.Y), Color.White));
+			Assert.True(Near(b.GetPixel(a1.X, a1.Y), SeriesColor(chart, 1)));
+		}
+	}
+
+	[Fact]
 	public void PolarPutsXAsAnAngleFromTheStartInDegreesOrRadians()
 	{
 		C1Chart chart = NewChart(Chart2DTypeEnum.Polar, new double[] { 10, 10, 5 });

@@ -278,8 +278,8 @@ namespace C1.Win.C1Chart
 		/// Pies: one pie per point index, laid out in a grid; each series is a slice of
 		/// Y / (sum of the pie's Y) of the circle, the first starting at Pie.Start degrees
 		/// (clockwise from 3 o'clock). A slice is pushed out from the centre by Offset percent of
-		/// the radius. With Use3D and a View3D depth the pie is tilted by the elevation and gets
-		/// side walls Depth pixels high.
+		/// the radius. The pies after the first are Pie.OtherOffset percent smaller across. With Use3D
+		/// and a View3D depth the pie is tilted by the elevation and gets side walls Depth pixels high.
 		/// </summary>
 		void DrawPies(Graphics g)
 		{
@@ -298,7 +298,7 @@ namespace C1.Win.C1Chart
 			float tilt = is3d && v.Elevation > 0 ? (float)Math.Sin(v.Elevation * baseChartUtils.toRadian) : 1f, depth = is3d ? v.Depth : 0;
 			int cols = (int)Math.Ceiling(Math.Sqrt(np)), rows = (np + cols - 1) / cols;
 			float cw = m_plot.Width / (float)cols, ch = m_plot.Height / (float)rows;
-			float rad = Math.Max(1f, Math.Min(cw / 2, (ch - depth) / (2 * tilt)) / (1 + maxOff / 100f) - 2);
+			float first = Math.Max(1f, Math.Min(cw / 2, (ch - depth) / (2 * tilt)) / (1 + maxOff / 100f) - 2);
 			ArrayList tops = new ArrayList(), sides = new ArrayList();
 			using (Pen pen = Outline())
 			{
@@ -307,6 +307,7 @@ namespace C1.Win.C1Chart
 					double total = 0;
 					foreach (ChartDataSeries s in sl) total += SliceValue(s, p);
 					if (total <= 0) continue;
+					float rad = p == 0 ? first : Math.Max(1f, first * (100 - m_group.Pie.OtherOffset) / 100f);
 					PointF c = new PointF(m_plot.X + cw * (p % cols + 0.5f), m_plot.Y + ch * (p / cols + 0.5f) - depth / 2);
 					float a = m_group.Pie.Start;
 					for (int si = 0; si < sl.Count; si++)
