@@ -74,6 +74,44 @@ public class CoordinateTests
 		Assert.Equal(30, dy, 0);
 	}
 
+	/// <summary>Polar and radar charts map data through the circle they draw, both ways; a pie has no data coordinates.</summary>
+	[Fact]
+	public void PolarAndRadarMapThroughTheCircleAndAPieHasNone()
+	{
+		C1Chart c = Chart(new double[] { 10, 20, 30 });
+		ChartGroup g = c.ChartGroups[0];
+		g.ChartType = Chart2DTypeEnum.Polar;
+		double[][] xs = { new double[] { 0, 90, 180 }, new double[] { 0, Math.PI / 2, Math.PI } };
+		int x = 0, y = 0, px = 0, py = 0;
+		double dx = 0, dy = 0;
+		for (int u = 0; u < 2; u++)
+		{
+			g.ChartData.SeriesList[0].X.CopyDataIn(xs[u]);
+			c.GetImage().Dispose();
+			Assert.True(g.DataCoordToCoord(xs[u][1], 20, ref x, ref y));
+			g.DataIndexToCoord(0, 1, ref px, ref py);
+			Assert.Equal(new Point(px, py), new Point(x, y));
+			g.DataIndexToCoord(0, 2, ref px, ref py);
+			Assert.True(g.CoordToDataCoord(px, py, ref dx, ref dy));
+			Assert.Equal(xs[u][2], dx, u == 0 ? 0 : 2);
+			Assert.Equal(30, dy, 0);
+			// then in radians, turned by a start of 1
+			g.Polar.Degrees = false;
+			g.Polar.Start = 1;
+		}
+		g.ChartType = Chart2DTypeEnum.Radar;
+		c.GetImage().Dispose();
+		Assert.True(g.DataCoordToCoord(120, 20, ref x, ref y));
+		g.DataIndexToCoord(0, 1, ref px, ref py);
+		Assert.Equal(new Point(px, py), new Point(x, y));
+		g.ChartType = Chart2DTypeEnum.Pie;
+		c.GetImage().Dispose();
+		Assert.True(g.DataCoordToCoord(1, 20, ref x, ref y));
+		Assert.False(PointD.isPoint(new Point(x, y)));
+		Assert.True(g.CoordToDataCoord(px, py, ref dx, ref dy));
+		Assert.True(double.IsNaN(dx) && double.IsNaN(dy));
+	}
+
 	/// <summary>The series under a legend point; a series left out of the legend keeps the index of its entry right.</summary>
 	[Fact]
 	public void SeriesUnderALegendPoint()

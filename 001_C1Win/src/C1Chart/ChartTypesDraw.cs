@@ -386,6 +386,26 @@ namespace C1.Win.C1Chart
 		/// <summary>Where Y lies along the radius: 0 at the centre (axis minimum), 1 on the circle.</summary>
 		double RadiusFraction(double y) { double f = m_y.Fraction(y); return double.IsNaN(f) ? 0 : Math.Max(0, Math.Min(1, f)); }
 
+		/// <summary>Whether group cg is drawn on the circle (polar or radar).</summary>
+		static bool IsCircular(ChartGroup cg) { return cg.ChartType == Chart2DTypeEnum.Polar || cg.ChartType == Chart2DTypeEnum.Radar; }
+
+		/// <summary>The client point of data (x, y) on the circle: x the angle from the start (degrees or radians as set), y along the radius.</summary>
+		PointF CircularPoint(double x, double y)
+		{
+			PointF c; float r;
+			Circle(m_group._chart._chartarea, m_plot, out c, out r);
+			return OnCircle(c, r, Settings(m_group).GetStartDegrees() + Settings(m_group)._toDegrees(x), RadiusFraction(y));
+		}
+
+		/// <summary>The inverse of CircularPoint: the angle from the start (within one turn) and the Y value at that distance from the centre.</summary>
+		PointD CircularData(int x, int y)
+		{
+			PointF c; float r;
+			Circle(m_group._chart._chartarea, m_plot, out c, out r);
+			double dx = x - c.X, dy = c.Y - y, deg = Math.Atan2(dy, dx) / baseChartUtils.toRadian - Settings(m_group).GetStartDegrees();
+			return new PointD(Settings(m_group)._fromDegrees((deg % 360 + 360) % 360), m_y.FromFraction(Math.Sqrt(dx * dx + dy * dy) / r));
+		}
+
 		/// <summary>
 		/// Polar: X is the angle (degrees or radians as Polar.Degrees says) added to the start angle,
 		/// Y the distance from the centre. Radar: point i stands on spoke i of as many spokes as
