@@ -31,6 +31,8 @@ public class SaveLoadTests
 		s.Y.DataType = typeof(float);
 		AddSeries(g1, "south", new double[] { 1, 2 }, new double[] { -1, 0.1 });
 		g1.ChartType = Chart2DTypeEnum.XYPlot;
+		g1.Polar.Degrees = false;
+		g1.Polar.Start = 1;
 		c.Header.Text = "Sales";
 		c.Header.Style.ForeColor = Color.Navy;
 		c.Header.Style.Font = new Font(FontFamily.GenericSansSerif, 14f);
@@ -81,6 +83,7 @@ public class SaveLoadTests
 			Assert.Equal(LinePatternEnum.Dash, s.LineStyle.Pattern);
 			Assert.Equal(SymbolShapeEnum.Star, s.SymbolStyle.Shape);
 			Assert.Equal("south", b.ChartGroups[1].ChartData.SeriesList[0].Label);
+			Assert.Equal(1, b.ChartGroups[1].Polar.Start);
 			Assert.Equal("Sales", b.Header.Text);
 			Assert.Equal(Color.Navy.ToArgb(), b.Header.Style.ForeColor.ToArgb());
 			Assert.Equal(14f, b.Header.Style.Font.Size);

@@ -1876,29 +1876,6 @@ namespace C1.Win.C1Chart
         }
 
         /// <summary>
-        /// Gets or sets the starting angle of Polar and Radar charts.  The angle is measured
-        /// in degrees if the Degrees property is true, radians otherwise 
-        /// </summary>
-        [
-        Description("Gets or sets the starting angle of Polar and Radar charts.  The angle is measured in degrees if the Degrees property is true, radians otherwise"),
-        DefaultValue(0.0),
-        RefreshProperties(RefreshProperties.Repaint)
-        ]
-        public double Start
-        {
-            get { return m_start; }
-            set 
-            {
-                // The upper bound is value % _circularMax and negatives clamp to 0. In degree mode
-                // 370 stores 10. In radian mode 7.0 stores about 0.717 (7 - 2π).
-                if (clampDouble(ref m_start, value, 0, value % _circularMax))
-                {
-                    NotifyChanges();
-                }
-            }
-        }
-
-        /// <summary>
         /// Gets or sets whether the X data values and Start value reflect angles in degrees (true)
         /// or radians (false) for Polar charts and Radar 
         /// </summary>
@@ -1927,6 +1904,31 @@ namespace C1.Win.C1Chart
                         m_start = m_start * (57.29577951308232);
                     }
                     m_degrees = value;
+                    NotifyChanges();
+                }
+            }
+        }
+
+        // Start comes after Degrees: a loaded chart sets its properties in declaration order, and
+        // the Degrees setter rescales the start, so Start must be set in the loaded unit last.
+        /// <summary>
+        /// Gets or sets the starting angle of Polar and Radar charts.  The angle is measured
+        /// in degrees if the Degrees property is true, radians otherwise 
+        /// </summary>
+        [
+        Description("Gets or sets the starting angle of Polar and Radar charts.  The angle is measured in degrees if the Degrees property is true, radians otherwise"),
+        DefaultValue(0.0),
+        RefreshProperties(RefreshProperties.Repaint)
+        ]
+        public double Start
+        {
+            get { return m_start; }
+            set 
+            {
+                // The upper bound is value % _circularMax and negatives clamp to 0. In degree mode
+                // 370 stores 10. In radian mode 7.0 stores about 0.717 (7 - 2π).
+                if (clampDouble(ref m_start, value, 0, value % _circularMax))
+                {
                     NotifyChanges();
                 }
             }
