@@ -334,14 +334,17 @@ public class ChartTypeTests
 		chart.ChartGroups[1].ChartType = Chart2DTypeEnum.Bar;
 		AddSeries(chart.ChartGroups[1], new double[] { 100, 200 });
 		chart.ChartArea.AxisY2.Visible = true;
-		using (Bitmap b = Draw(chart))
-		{
-			Assert.Equal(200, chart.ChartArea.AxisY2.Max);
-			Assert.Equal(2, chart.ChartArea.AxisY.Max);
-			Rectangle plot = new Rectangle(chart.ChartArea.PlotArea.Location, chart.ChartArea.PlotArea.Size);
-			Assert.InRange(Pos(chart, 0, 1, 1).Y, plot.Top - 1, plot.Top + 1);
-			Assert.InRange(Pos(chart, 0, 0, 1).Y, plot.Top + plot.Height / 2 - 1, plot.Top + plot.Height / 2 + 1);
-		}
+		for (int g = 1; g >= 0; g--)
+			using (Bitmap b = Draw(chart))
+			{
+				Assert.Equal(200, chart.ChartArea.AxisY2.Max);
+				Assert.Equal(2, chart.ChartArea.AxisY.Max);
+				Rectangle plot = new Rectangle(chart.ChartArea.PlotArea.Location, chart.ChartArea.PlotArea.Size);
+				Assert.InRange(Pos(chart, 0, 1, g).Y, plot.Top - 1, plot.Top + 1);
+				Assert.InRange(Pos(chart, 0, 0, g).Y, plot.Top + plot.Height / 2 - 1, plot.Top + plot.Height / 2 + 1);
+				// drawn first, the second group keeps its axis
+				chart.ChartGroups[1].DrawingOrder = 0;
+			}
 	}
 
 	[Fact]

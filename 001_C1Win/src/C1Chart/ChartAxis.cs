@@ -105,7 +105,7 @@ namespace C1.Win.C1Chart
 		#region scale
 		void Update() { if (m_area != null && (m_autoMin || m_autoMax || m_autoMajor || m_autoMinor)) calculateParameters(null); }
 
-		/// <summary>The data range this axis shows: X of all groups, Y of group 0, Y2 of group 1 (Y's when it has none).</summary>
+		/// <summary>The data range this axis shows: X of all groups, Y of the group made first, Y2 of the second (Y's when it has none).</summary>
 		bool DataRange(out double min, out double max)
 		{
 			min = double.MaxValue; max = double.MinValue;
@@ -115,14 +115,15 @@ namespace C1.Win.C1Chart
 			{
 				if (m_id == AxisIdEnum.Y && gi != 0) continue;
 				if (m_id == AxisIdEnum.Y2 && gi != 1) continue;
-				ChartData cd = chart.ChartGroups[gi].ChartData;
+				ChartGroup cg = (ChartGroup)chart.ChartGroups.m_groups.m_byAxis[gi];
+				ChartData cd = cg.ChartData;
 				if (cd.SeriesList.Count == 0) continue;
 				double xx = 0, xn = 0, yx = 0, yn = 0;
 				if (m_isLog) cd.getDataExtremesPos(ref xx, ref xn, ref yx, ref yn, _isAxisX, !_isAxisX);
 				else cd.getDataExtremes(ref xx, ref xn, ref yx, ref yn);
 				double hi = _isAxisX ? xx : yx, lo = _isAxisX ? xn : yn;
 				if (cd.IsHole(hi) || cd.IsHole(lo) || hi < lo) continue;
-				PlotCache.AdjustRange(chart.ChartGroups[gi], _isAxisX, m_isLog, ref lo, ref hi);
+				PlotCache.AdjustRange(cg, _isAxisX, m_isLog, ref lo, ref hi);
 				min = Math.Min(min, lo); max = Math.Max(max, hi);
 			}
 			if (min <= max) return true;

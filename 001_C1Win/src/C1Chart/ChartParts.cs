@@ -102,7 +102,7 @@ namespace C1.Win.C1Chart
 			for (int i = 0; i < m_chart.ChartGroups.Count; i++)
 			{
 				ChartGroup cg = m_chart.ChartGroups[i];
-				PlotCache pc = new PlotCache(cg, AxisX, i == 0 ? AxisY : AxisY2, plot);
+				PlotCache pc = new PlotCache(cg, AxisX, m_chart.ChartGroups.m_groups.m_byAxis.IndexOf(cg) == 0 ? AxisY : AxisY2, plot);
 				cg._plotCache = pc;
 				if (_plotarea.Visible) pc.Draw(g);
 			}

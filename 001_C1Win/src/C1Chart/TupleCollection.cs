@@ -78,6 +78,8 @@ namespace C1.Win.C1Chart
         }
 
 		internal C1.Win.C1Chart.ChartGroups m_parent = null;
+		// The groups as made: the first is drawn on AxisY, the second on AxisY2, whatever their drawing order.
+		internal ArrayList m_byAxis;
 
 		#region Insert/Remove Group
 		public ChartGroupsCollection(C1.Win.C1Chart.ChartGroups parent)
@@ -96,6 +98,7 @@ namespace C1.Win.C1Chart
 								new ChartGroup(m_parent,"Group2"),
 							});
 			InnerList.TrimToSize();
+			m_byAxis = new ArrayList(InnerList);
 		}
 
 		#endregion
@@ -141,8 +144,8 @@ namespace C1.Win.C1Chart
 			InnerList.Remove(obj);
 			InnerList.Insert(index, tmp);
 			tmp = null;
-			// Order decides which group is drawn over the other, so the chart is repainted after
-			// every move.
+			// Order decides which group is drawn over the other (each keeps its Y axis, m_byAxis),
+			// so the chart is repainted after every move.
 			m_parent.NotifyChanges();
 		}
 		#endregion
