@@ -234,6 +234,20 @@ public class ChartTypeTests
 	}
 
 	[Fact]
+	public void BubblesAtTheEndsOfTheYRangeStayInThePlot()
+	{
+		C1Chart chart = NewChart(Chart2DTypeEnum.Bubble, new double[] { 1, 5, 10 });
+		chart.ChartGroups[0].ChartData.SeriesList[0].Y1.CopyDataIn(new double[] { 3, 3, 3 });
+		using (Draw(chart))
+		{
+			Rectangle plot = new Rectangle(chart.ChartArea.PlotArea.Location, chart.ChartArea.PlotArea.Size);
+			float r = Math.Min(plot.Width, plot.Height) * chart.ChartGroups[0].Bubble.MaximumSize / 200;
+			Assert.True(Pos(chart, 0, 2).Y - r >= plot.Top, Pos(chart, 0, 2) + " " + plot);
+			Assert.True(Pos(chart, 0, 0).Y + r <= plot.Bottom, Pos(chart, 0, 0) + " " + plot);
+		}
+	}
+
+	[Fact]
 	public void BubbleSizeGrowsWithY1ByDiameterOrArea()
 	{
 		C1Chart chart = NewChart(Chart2DTypeEnum.Bubble, new double[] { 5, 5, 5 });

@@ -69,7 +69,9 @@ namespace C1.Win.C1Chart
 
 		/// <summary>
 		/// Widens an axis' data range for the chart type of group cg: X by half a bar (bubble, candle) on
-		/// both ends, Y of bars, areas, polar and radar charts down (or up) to 0 on a linear axis.
+		/// both ends, Y of bars, areas, polar and radar charts down (or up) to 0 on a linear axis, and
+		/// linear Y of bubbles on both ends by the largest bubble's share of the plot, so that bubbles up
+		/// to half the plot stay whole at the top and bottom.
 		/// </summary>
 		internal static void AdjustRange(ChartGroup cg, bool isX, bool log, ref double lo, ref double hi)
 		{
@@ -82,6 +84,11 @@ namespace C1.Win.C1Chart
 			else if (!isX && !log && (t == Chart2DTypeEnum.Bar || t == Chart2DTypeEnum.Area || t == Chart2DTypeEnum.Polar || t == Chart2DTypeEnum.Radar))
 			{
 				lo = Math.Min(lo, 0); hi = Math.Max(hi, 0);
+			}
+			else if (!isX && !log && t == Chart2DTypeEnum.Bubble)
+			{
+				double h = (hi - lo) * Math.Max(cg.Bubble.MinimumSize, cg.Bubble.MaximumSize) / 100;
+				lo -= h; hi += h;
 			}
 		}
 		#endregion
