@@ -355,7 +355,8 @@ namespace C1.Win.C1Chart.Designer
 			// 
 			// columnHeader2
 			// 
-			this.columnHeader2.Width = 16;
+			// Mono spaces SmallIcon items by this width: 80 holds a 64-pixel image and its number.
+			this.columnHeader2.Width = 80;
 			// 
 			// ilLine
 			// 
@@ -406,7 +407,7 @@ namespace C1.Win.C1Chart.Designer
 			// 
 			this.btnRemSer.Location = new System.Drawing.Point(96, 132);
 			this.btnRemSer.Name = "btnRemSer";
-			this.btnRemSer.Size = new System.Drawing.Size(56, 20);
+			this.btnRemSer.Size = new System.Drawing.Size(56, 23);
 			this.btnRemSer.TabIndex = 5;
 			this.btnRemSer.Text = "Remove";
 			this.btnRemSer.Click += new System.EventHandler(this.btnRemSer_Click);
@@ -415,7 +416,7 @@ namespace C1.Win.C1Chart.Designer
 			// 
 			this.btnAddSer.Location = new System.Drawing.Point(16, 132);
 			this.btnAddSer.Name = "btnAddSer";
-			this.btnAddSer.Size = new System.Drawing.Size(56, 20);
+			this.btnAddSer.Size = new System.Drawing.Size(56, 23);
 			this.btnAddSer.TabIndex = 4;
 			this.btnAddSer.Text = "Add";
 			this.btnAddSer.Click += new System.EventHandler(this.btnAddSer_Click);

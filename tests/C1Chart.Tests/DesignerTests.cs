@@ -101,6 +101,19 @@ public class DesignerTests
 		item.GetType().GetMethod("EditValue", BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance).Invoke(item, new object[] { view });
 	}
 
+	/// <summary>Whether a button draws its caption: dark pixels inside its edge.</summary>
+	static bool ShowsCaption(Button b)
+	{
+		using (Bitmap bm = new Bitmap(b.Width, b.Height))
+		{
+			b.DrawToBitmap(bm, new Rectangle(Point.Empty, b.Size));
+			for (int x = 3; x < b.Width - 3; x++)
+				for (int y = 3; y < b.Height - 3; y++)
+					if (bm.GetPixel(x, y).GetBrightness() < 0.3f) return true;
+		}
+		return false;
+	}
+
 	static PropertyGrid Grid(Form host, object selected)
 	{
 		PropertyGrid pg = new PropertyGrid();
@@ -179,11 +192,13 @@ public class DesignerTests
 			ListView types = F<ListView>(w, "lvTypes"), subs = F<ListView>(w, "lvSubtypes");
 			types.Items[2].Selected = true;           // Bar
 			Assert.Equal(8, subs.Items.Count);
+			for (int i = 1; i < subs.Items.Count; i++) Assert.False(subs.Items[i - 1].Bounds.IntersectsWith(subs.Items[i].Bounds)); // each sub-type apart
 			subs.Items[2].Selected = true;            // stacked bars
 			F<Button>(w, "btnNext").PerformClick();
 			pages++;
 			Assert.Equal(Chart2DTypeEnum.Bar, chart.ChartGroups[0].ChartType);
 			ListBox series = F<ListBox>(w, "lbSer");
+			Assert.True(ShowsCaption(F<Button>(w, "btnAddSer")) && ShowsCaption(F<Button>(w, "btnRemSer")));
 			Assert.Single(series.Items);
 			F<Button>(w, "btnAddSer").PerformClick();
 			Assert.Equal(2, series.Items.Count);
