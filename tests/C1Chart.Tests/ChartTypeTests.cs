@@ -161,6 +161,26 @@ public class ChartTypeTests
 	}
 
 	[Fact]
+	public void PieOtherOffsetShrinksThePiesAfterTheFirst()
+	{
+		C1Chart chart = NewChart(Chart2DTypeEnum.Pie, new double[] { 1, 1 }, new double[] { 3, 3 });
+		Point a0, a1, b0, b1;
+		using (Draw(chart)) { a0 = Pos(chart, 0, 0); a1 = Pos(chart, 1, 0); b0 = Pos(chart, 0, 1); b1 = Pos(chart, 1, 1); }
+		chart.ChartGroups[0].Pie.OtherOffset = 50;
+		using (Bitmap b = Draw(chart))
+		{
+			Assert.Equal(a0, Pos(chart, 0, 0));
+			Assert.Equal(a1, Pos(chart, 1, 0));
+			// the second pie keeps its centre and is half as wide: its slices' points come in halfway
+			Point c = new Point((b0.X + b1.X) / 2, (b0.Y + b1.Y) / 2), n0 = Pos(chart, 0, 1);
+			Assert.InRange(n0.X - c.X, (b0.X - c.X) / 2 - 1, (b0.X - c.X) / 2 + 1);
+			Assert.InRange(n0.Y - c.Y, (b0.Y - c.Y) / 2 - 1, (b0.Y - c.Y) / 2 + 1);
+			Assert.True(Near(b.GetPixel(b1.X, b1.Y), Color.White));
+			Assert.True(Near(b.GetPixel(a1.X, a1.Y), SeriesColor(chart, 1)));
+		}
+	}
+
+	[Fact]
 	public void PolarPutsXAsAnAngleFromTheStartInDegreesOrRadians()
 	{
 		C1Chart chart = NewChart(Chart2DTypeEnum.Polar, new double[] { 10, 10, 5 });
@@ -210,6 +230,20 @@ public class ChartTypeTests
 			Color f = b.GetPixel(c.X + (e.X - c.X) * 3 / 4, c.Y - (c.Y - n.Y) / 8);
 			Color lc = SeriesColor(chart, 0);
 			Assert.True(Near(f, Color.FromArgb((lc.R + 255) / 2, (lc.G + 255) / 2, (lc.B + 255) / 2)), f.ToString());
+		}
+	}
+
+	[Fact]
+	public void BubblesAtTheEndsOfTheYRangeStayInThePlot()
+	{
+		C1Chart chart = NewChart(Chart2DTypeEnum.Bubble, new double[] { 1, 5, 10 });
+		chart.ChartGroups[0].ChartData.SeriesList[0].Y1.CopyDataIn(new double[] { 3, 3, 3 });
+		using (Draw(chart))
+		{
+			Rectangle plot = new Rectangle(chart.ChartArea.PlotArea.Location, chart.ChartArea.PlotArea.Size);
+			float r = Math.Min(plot.Width, plot.Height) * chart.ChartGroups[0].Bubble.MaximumSize / 200;
+			Assert.True(Pos(chart, 0, 2).Y - r >= plot.Top, Pos(chart, 0, 2) + " " + plot);
+			Assert.True(Pos(chart, 0, 0).Y + r <= plot.Bottom, Pos(chart, 0, 0) + " " + plot);
 		}
 	}
 
@@ -314,14 +348,17 @@ public class ChartTypeTests
 		chart.ChartGroups[1].ChartType = Chart2DTypeEnum.Bar;
 		AddSeries(chart.ChartGroups[1], new double[] { 100, 200 });
 		chart.ChartArea.AxisY2.Visible = true;
-		using (Bitmap b = Draw(chart))
-		{
-			Assert.Equal(200, chart.ChartArea.AxisY2.Max);
-			Assert.Equal(2, chart.ChartArea.AxisY.Max);
-			Rectangle plot = new Rectangle(chart.ChartArea.PlotArea.Location, chart.ChartArea.PlotArea.Size);
-			Assert.InRange(Pos(chart, 0, 1, 1).Y, plot.Top - 1, plot.Top + 1);
-			Assert.InRange(Pos(chart, 0, 0, 1).Y, plot.Top + plot.Height / 2 - 1, plot.Top + plot.Height / 2 + 1);
-		}
+		for (int g = 1; g >= 0; g--)
+			using (Bitmap b = Draw(chart))
+			{
+				Assert.Equal(200, chart.ChartArea.AxisY2.Max);
+				Assert.Equal(2, chart.ChartArea.AxisY.Max);
+				Rectangle plot = new Rectangle(chart.ChartArea.PlotArea.Location, chart.ChartArea.PlotArea.Size);
+				Assert.InRange(Pos(chart, 0, 1, g).Y, plot.Top - 1, plot.Top + 1);
+				Assert.InRange(Pos(chart, 0, 0, g).Y, plot.Top + plot.Height / 2 - 1, plot.Top + plot.Height / 2 + 1);
+				// drawn first, the second group keeps its axis
+				chart.ChartGroups[1].DrawingOrder = 0;
+			}
 	}
 
 	[Fact]

@@ -69,7 +69,9 @@ namespace C1.Win.C1Chart
 
 		/// <summary>
 		/// Widens an axis' data range for the chart type of group cg: X by half a bar (bubble, candle) on
-		/// both ends, Y of bars, areas, polar and radar charts down (or up) to 0 on a linear axis.
+		/// both ends, Y of bars, areas, polar and radar charts down (or up) to 0 on a linear axis, and
+		/// linear Y of bubbles on both ends by the largest bubble's share of the plot, so that bubbles up
+		/// to half the plot stay whole at the top and bottom.
 		/// </summary>
 		internal static void AdjustRange(ChartGroup cg, bool isX, bool log, ref double lo, ref double hi)
 		{
@@ -82,6 +84,11 @@ namespace C1.Win.C1Chart
 			else if (!isX && !log && (t == Chart2DTypeEnum.Bar || t == Chart2DTypeEnum.Area || t == Chart2DTypeEnum.Polar || t == Chart2DTypeEnum.Radar))
 			{
 				lo = Math.Min(lo, 0); hi = Math.Max(hi, 0);
+			}
+			else if (!isX && !log && t == Chart2DTypeEnum.Bubble)
+			{
+				double h = (hi - lo) * Math.Max(cg.Bubble.MinimumSize, cg.Bubble.MaximumSize) / 100;
+				lo -= h; hi += h;
 			}
 		}
 		#endregion
@@ -278,8 +285,8 @@ namespace C1.Win.C1Chart
 		/// Pies: one pie per point index, laid out in a grid; each series is a slice of
 		/// Y / (sum of the pie's Y) of the circle, the first starting at Pie.Start degrees
 		/// (clockwise from 3 o'clock). A slice is pushed out from the centre by Offset percent of
-		/// the radius. With Use3D and a View3D depth the pie is tilted by the elevation and gets
-		/// side walls Depth pixels high.
+		/// the radius. The pies after the first are Pie.OtherOffset percent smaller across. With Use3D
+		/// and a View3D depth the pie is tilted by the elevation and gets side walls Depth pixels high.
 		/// </summary>
 		void DrawPies(Graphics g)
 		{
@@ -298,7 +305,7 @@ namespace C1.Win.C1Chart
 			float tilt = is3d && v.Elevation > 0 ? (float)Math.Sin(v.Elevation * baseChartUtils.toRadian) : 1f, depth = is3d ? v.Depth : 0;
 			int cols = (int)Math.Ceiling(Math.Sqrt(np)), rows = (np + cols - 1) / cols;
 			float cw = m_plot.Width / (float)cols, ch = m_plot.Height / (float)rows;
-			float rad = Math.Max(1f, Math.Min(cw / 2, (ch - depth) / (2 * tilt)) / (1 + maxOff / 100f) - 2);
+			float first = Math.Max(1f, Math.Min(cw / 2, (ch - depth) / (2 * tilt)) / (1 + maxOff / 100f) - 2);
 			ArrayList tops = new ArrayList(), sides = new ArrayList();
 			using (Pen pen = Outline())
 			{
@@ -307,6 +314,7 @@ namespace C1.Win.C1Chart
 					double total = 0;
 					foreach (ChartDataSeries s in sl) total += SliceValue(s, p);
 					if (total <= 0) continue;
+					float rad = p == 0 ? first : Math.Max(1f, first * (100 - m_group.Pie.OtherOffset) / 100f);
 					PointF c = new PointF(m_plot.X + cw * (p % cols + 0.5f), m_plot.Y + ch * (p / cols + 0.5f) - depth / 2);
 					float a = m_group.Pie.Start;
 					for (int si = 0; si < sl.Count; si++)
@@ -384,6 +392,26 @@ namespace C1.Win.C1Chart
 
 		/// <summary>Where Y lies along the radius: 0 at the centre (axis minimum), 1 on the circle.</summary>
 		double RadiusFraction(double y) { double f = m_y.Fraction(y); return double.IsNaN(f) ? 0 : Math.Max(0, Math.Min(1, f)); }
+
+		/// <summary>Whether group cg is drawn on the circle (polar or radar).</summary>
+		static bool IsCircular(ChartGroup cg) { return cg.ChartType == Chart2DTypeEnum.Polar || cg.ChartType == Chart2DTypeEnum.Radar; }
+
+		/// <summary>The client point of data (x, y) on the circle: x the angle from the start (degrees or radians as set), y along the radius.</summary>
+		PointF CircularPoint(double x, double y)
+		{
+			PointF c; float r;
+			Circle(m_group._chart._chartarea, m_plot, out c, out r);
+			return OnCircle(c, r, Settings(m_group).GetStartDegrees() + Settings(m_group)._toDegrees(x), RadiusFraction(y));
+		}
+
+		/// <summary>The inverse of CircularPoint: the angle from the start (within one turn) and the Y value at that distance from the centre.</summary>
+		PointD CircularData(int x, int y)
+		{
+			PointF c; float r;
+			Circle(m_group._chart._chartarea, m_plot, out c, out r);
+			double dx = x - c.X, dy = c.Y - y, deg = Math.Atan2(dy, dx) / baseChartUtils.toRadian - Settings(m_group).GetStartDegrees();
+			return new PointD(Settings(m_group)._fromDegrees((deg % 360 + 360) % 360), m_y.FromFraction(Math.Sqrt(dx * dx + dy * dy) / r));
+		}
 
 		/// <summary>
 		/// Polar: X is the angle (degrees or radians as Polar.Degrees says) added to the start angle,
