@@ -29,7 +29,7 @@ namespace ComHost
         public string Iid { get; set; }
     }
 
-    /// <summary>A failing call: its HRESULT and the text the caller gets.</summary>
+    /// <summary>A failing call: its HRESULT and the text the caller gets (none: the system's text for the code).</summary>
     public class Fault : Exception
     {
         public const int E_NOINTERFACE = unchecked((int)0x80004002), E_FAIL = unchecked((int)0x80004005),
@@ -39,7 +39,7 @@ namespace ComHost
             DISP_E_BADVARTYPE = unchecked((int)0x80020008), DISP_E_EXCEPTION = unchecked((int)0x80020009),
             DISP_E_BADINDEX = unchecked((int)0x8002000B), DISP_E_BADPARAMCOUNT = unchecked((int)0x8002000E);
 
-        public Fault(int hr, string message) : base(message) { HResult = hr; }
+        public Fault(int hr, string message) : base(message ?? "") { HResult = hr; }
 
         static readonly Dictionary<int, string> texts = new Dictionary<int, string>
         {

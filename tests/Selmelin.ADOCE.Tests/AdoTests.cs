@@ -195,6 +195,16 @@ public class ComRuntimeTests
     }
 
     [Fact]
+    public void FailedCallByNameThrowsTheSystemText()
+    {
+        using (var o = new ComObject("ADOCE.Connection.3.1"))
+        {
+            Assert.Equal("0x80020006: Unknown name.", Assert.Throws<ComException>(() => o.Invoke("NoSuchMember", InvokeFlags.Method)).Message);
+            Assert.Equal("0x8002000E: Invalid number of parameters.", Assert.Throws<ComException>(() => o.Invoke("Close", InvokeFlags.Method, 1)).Message);
+        }
+    }
+
+    [Fact]
     public void EventReachesComEventAndItsOutParameterComesBack()
     {
         using (var o = new ComObject("ADOCE.Connection.3.1"))
