@@ -152,6 +152,9 @@ public class AdoTests : IDisposable
         conn.BeginTrans();
         conn.Execute("DELETE FROM item WHERE id = 1").Dispose();
         conn.CommitTrans();
+        conn.BeginTrans();
+        conn.Execute("DELETE FROM item").Dispose();
+        using (var rs = Table()) rs.RollbackTrans();
         using (var rs = conn.Execute("SELECT * FROM item")) Assert.Equal(2, rs.RecordCount);
     }
 

@@ -456,6 +456,8 @@ namespace ComHost.Servers
             return false;
         }
 
+        public void RollbackTrans() { Check(); connection.RollbackTrans(); }
+
         public void MoveFirst() { Check(); Settle(); pos = 0; }
         public void MoveLast() { Check(); Settle(); pos = view.Count - 1; if (pos < 0) pos = 0; }
 
