@@ -159,6 +159,36 @@ public class AdoTests : IDisposable
     }
 
     [Fact]
+    public void SeekMovesInTheOrderOfTheIndex()
+    {
+        conn.Execute("INSERT INTO item VALUES (4, 'ink', 9.0)").Dispose();
+        conn.Execute("CREATE INDEX byname ON item (name, price)").Dispose();
+        using (var rs = Table())
+        {
+            Assert.True(rs.Supports(AdoCursorOptionEnum.adSeek));
+            rs.Index = "byname";
+            rs.Seek(new object[] { "INK" });
+            Assert.Equal(2, rs.Fields["id"].Value);
+            rs.MoveNext();
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "ink" }, AdoSeekEnum.adSeekLastEQ);
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "ink", 3.0 }, AdoSeekEnum.adSeekAfter);
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "o" }, AdoSeekEnum.adSeekAfterEQ);
+            Assert.Equal("pad", rs.Fields["name"].Value);
+            rs.Seek(new object[] { "pad" }, AdoSeekEnum.adSeekBefore);
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "o" }, AdoSeekEnum.adSeekBeforeEQ);
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "zz" });
+            Assert.True(rs.EOF);
+            rs.Seek(new object[] { "a" }, AdoSeekEnum.adSeekBefore);
+            Assert.True(rs.EOF);
+        }
+    }
+
+    [Fact]
     public void FailingStatementFillsErrorsAndThrowsItsText()
     {
         var e = Assert.Throws<ComException>(() => conn.Execute("SELECT * FROM nowhere"));

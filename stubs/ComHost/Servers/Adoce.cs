@@ -513,7 +513,7 @@ namespace ComHost.Servers
 
         public bool Supports(int cursorOptions)
         {
-            int supported = 256 | 512 | 8192 | 16384 | 524288 | (Table != null ? 16778240 | 16779264 | 16809984 : 0);
+            int supported = 256 | 512 | 8192 | 16384 | 524288 | (Table != null ? 16778240 | 16779264 | 16809984 | 4194304 | 8388608 : 0);
             return (cursorOptions & ~supported) == 0;
         }
 
@@ -526,6 +526,40 @@ namespace ComHost.Servers
             for (; i >= 0 && i < view.Count; i += searchDirection)
                 if (!view[i].Deleted && test(n => Get(view[i].Values, n))) break;
             pos = Math.Max(-1, Math.Min(view.Count, i));
+        }
+
+        /// <summary>The rows take the order of the SQLite index that Index names; the current row becomes the one whose
+        /// key matches keyValues as seekOption asks (1 first equal, 2 last equal, 4 first at or after, 8 first after,
+        /// 16 last at or before, 32 last before), or EOF when none does.</summary>
+        public void Seek(object keyValues, int seekOption = 1)
+        {
+            Check();
+            Settle();
+            var key = connection.Guard(() =>
+            {
+                var names = new List<string>();
+                using (var cmd = connection.Command("SELECT name FROM pragma_index_info(@p0) ORDER BY seqno", Index))
+                using (var reader = cmd.ExecuteReader()) while (reader.Read()) names.Add(reader.GetString(0));
+                return names;
+            });
+            if (Table == null || key.Count == 0) throw Ado.ItemNotFound();
+            object[] values = keyValues is Array ? ((Array)keyValues).Cast<object>().ToArray() : new[] { keyValues };
+            Func<Row, object[]> keyOf = r => key.Select(n => Get(r.Values, n)).ToArray();
+            Comparison<object[]> compare = (a, b) => a.Zip(b, Criteria.Compare).FirstOrDefault(c => c != 0);
+            view = view.OrderBy(keyOf, Comparer<object[]>.Create(compare)).ToList();
+            int[] order = view.Select(r => compare(keyOf(r), values)).ToArray();
+            int i;
+            switch (seekOption)
+            {
+                case 1: i = Array.FindIndex(order, c => c == 0); break;
+                case 2: i = Array.FindLastIndex(order, c => c == 0); break;
+                case 4: i = Array.FindIndex(order, c => c >= 0); break;
+                case 8: i = Array.FindIndex(order, c => c > 0); break;
+                case 16: i = Array.FindLastIndex(order, c => c <= 0); break;
+                case 32: i = Array.FindLastIndex(order, c => c < 0); break;
+                default: throw new Fault(Ado.adErrInvalidArgument, "Arguments are of the wrong type, are out of acceptable range, or are in conflict with one another.");
+            }
+            pos = i < 0 ? view.Count : i;
         }
 
         /// <summary>Rows from the current one on, as [field, row], the current row left after the last one read.</summary>
