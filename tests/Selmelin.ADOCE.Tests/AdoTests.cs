@@ -210,6 +210,8 @@ public class AdoTests : IDisposable
         Assert.Contains("Data Source", names);
         Assert.Equal(file, conn.Properties["Data Source"].Value);
         Assert.Throws<ComException>(() => conn.Properties["Provider Name"].Value = "x");
+        conn.Properties["Data Source"].Value = "other.cdb";
+        Assert.Equal("other.cdb", conn.Properties["Data Source"].Value);
         names.Clear();
         using (var rs = Table())
             foreach (AdoField f in rs.Fields) names.Add(f.Name);

@@ -53,6 +53,7 @@ namespace ComHost.Servers
         internal SqliteConnection Db;
         internal SqliteTransaction Transaction;
         readonly Errors errors = new Errors();
+        Properties properties;
 
         public virtual string Version { get { return "3.1"; } }
         public int Attributes { get; set; }
@@ -66,7 +67,7 @@ namespace ComHost.Servers
         public Errors Errors { get { return errors; } }
         public Properties Properties
         {
-            get { return new Properties(new Property("Data Source", DataSource(ConnectionString ?? ""), 1536), new Property("Provider Name", Provider, 512)); }
+            get { return properties = properties ?? new Properties(new Property("Data Source", () => DataSource(ConnectionString ?? ""), 1536), new Property("Provider Name", () => Provider, 512)); }
         }
 
         /// <summary>The file that the connection string names: "Data Source=path;..." or the path alone.</summary>
@@ -211,18 +212,18 @@ namespace ComHost.Servers
     [ComServer(Interface = "Property")]
     public class Property
     {
-        object value;
-        public Property(string name, object value, int attributes) { Name = name; this.value = value; Attributes = attributes; }
+        Func<object> value;
+        public Property(string name, Func<object> value, int attributes) { Name = name; this.value = value; Attributes = attributes; }
         public string Name { get; private set; }
         public int Attributes { get; set; }
-        public int Type { get { return value == null ? 0 : Ado.TypeOf(value.GetType()) == 202 ? 8 : Ado.TypeOf(value.GetType()); } }
+        public int Type { get { return Value == null ? 0 : Ado.TypeOf(Value.GetType()) == 202 ? 8 : Ado.TypeOf(Value.GetType()); } }
         public object Value
         {
-            get { return value; }
+            get { return value(); }
             set
             {
                 if ((Attributes & 1024) == 0) throw new Fault(Ado.adErrIllegalOperation, "Operation is not allowed in this context.");
-                this.value = value;
+                this.value = () => value;
             }
         }
     }
@@ -297,6 +298,7 @@ namespace ComHost.Servers
         object[] buffer;
         Connection connection;
         object filter = 0;
+        Properties properties;
 
         public int CursorType { get; set; } = 0;
         public int LockType { get; set; } = 1;
@@ -312,7 +314,7 @@ namespace ComHost.Servers
         public Fields Fields { get { return new Fields(this); } }
         public Properties Properties
         {
-            get { return new Properties(new Property("Bookmarkable", true, 512), new Property("Updatability", Table != null ? 7 : 0, 512)); }
+            get { return properties = properties ?? new Properties(new Property("Bookmarkable", () => true, 512), new Property("Updatability", () => Table != null ? 7 : 0, 512)); }
         }
 
         public object ActiveConnection
