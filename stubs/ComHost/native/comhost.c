@@ -20,14 +20,15 @@
 typedef intptr_t P;
 typedef P (*slot_fn)(P, P, P, P, P, P);
 /* slot 0 is nonzero while the host's table is filled; the host clears it when its domain goes
- * away, after which calls fail with E_FAIL (finalizers at unload) until a new domain fills it. */
+ * away, after which calls fail with E_FAIL (finalizers at unload) and load nothing. */
 static volatile slot_fn table[SLOTS];
+static volatile int filled;
 static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
 
 static void load(void)
 {
     pthread_mutex_lock(&lock);
-    if (!table[0]) {
+    if (!table[0] && !filled) {
         MonoDomain *domain = mono_domain_get();
         MonoAssemblyName *name = mono_assembly_name_new("ComHost");
         MonoAssembly *assembly = mono_assembly_loaded(name);
@@ -46,13 +47,14 @@ static void load(void)
         int n = SLOTS;
         void *args[2] = { &t, &n };
         if (fill) mono_runtime_invoke(fill, NULL, args, NULL);
+        filled = table[0] != 0;
     }
     pthread_mutex_unlock(&lock);
 }
 
 static P call(int slot, P a, P b, P c, P d, P e, P f)
 {
-    if (!table[0]) load();
+    if (!table[0] && !filled) load();
     slot_fn fn = table[0] ? table[slot] : NULL;
     return fn ? fn(a, b, c, d, e, f) : (P)(int)0x80004005;
 }
