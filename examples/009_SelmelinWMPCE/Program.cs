@@ -26,7 +26,8 @@ static class Program
             x += 75;
         }
         player.Open(file);
-        player.Play();
+        if (player.HasError) form.Shown += (s, e) => MessageBox.Show(form, player.ErrorDescription, form.Text);
+        else player.Play();
         Application.Run(form);
     }
 
