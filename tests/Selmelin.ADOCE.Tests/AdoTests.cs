@@ -152,7 +152,40 @@ public class AdoTests : IDisposable
         conn.BeginTrans();
         conn.Execute("DELETE FROM item WHERE id = 1").Dispose();
         conn.CommitTrans();
+        conn.BeginTrans();
+        conn.Execute("DELETE FROM item").Dispose();
+        using (var rs = Table()) rs.RollbackTrans();
         using (var rs = conn.Execute("SELECT * FROM item")) Assert.Equal(2, rs.RecordCount);
+    }
+
+    [Fact]
+    public void SeekMovesInTheOrderOfTheIndex()
+    {
+        conn.Execute("INSERT INTO item VALUES (4, 'ink', 9.0)").Dispose();
+        conn.Execute("CREATE INDEX byname ON item (name, price)").Dispose();
+        using (var rs = Table())
+        {
+            Assert.True(rs.Supports(AdoCursorOptionEnum.adSeek));
+            rs.Index = "byname";
+            rs.Seek(new object[] { "INK" });
+            Assert.Equal(2, rs.Fields["id"].Value);
+            rs.MoveNext();
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "ink" }, AdoSeekEnum.adSeekLastEQ);
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "ink", 3.0 }, AdoSeekEnum.adSeekAfter);
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "o" }, AdoSeekEnum.adSeekAfterEQ);
+            Assert.Equal("pad", rs.Fields["name"].Value);
+            rs.Seek(new object[] { "pad" }, AdoSeekEnum.adSeekBefore);
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "o" }, AdoSeekEnum.adSeekBeforeEQ);
+            Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "zz" });
+            Assert.True(rs.EOF);
+            rs.Seek(new object[] { "a" }, AdoSeekEnum.adSeekBefore);
+            Assert.True(rs.EOF);
+        }
     }
 
     [Fact]
@@ -177,6 +210,8 @@ public class AdoTests : IDisposable
         Assert.Contains("Data Source", names);
         Assert.Equal(file, conn.Properties["Data Source"].Value);
         Assert.Throws<ComException>(() => conn.Properties["Provider Name"].Value = "x");
+        conn.Properties["Data Source"].Value = "other.cdb";
+        Assert.Equal("other.cdb", conn.Properties["Data Source"].Value);
         names.Clear();
         using (var rs = Table())
             foreach (AdoField f in rs.Fields) names.Add(f.Name);
@@ -192,6 +227,16 @@ public class ComRuntimeTests
         var e = Assert.Throws<ComException>(() => new ComObject("No.Such.Object"));
         Assert.Equal(unchecked((int)0x80040154), e.ErrorCode);
         Assert.Equal("0x80040154: Class not registered", e.Message);
+    }
+
+    [Fact]
+    public void FailedCallByNameThrowsTheSystemText()
+    {
+        using (var o = new ComObject("ADOCE.Connection.3.1"))
+        {
+            Assert.Equal("0x80020006: Unknown name.", Assert.Throws<ComException>(() => o.Invoke("NoSuchMember", InvokeFlags.Method)).Message);
+            Assert.Equal("0x8002000E: Invalid number of parameters.", Assert.Throws<ComException>(() => o.Invoke("Close", InvokeFlags.Method, 1)).Message);
+        }
     }
 
     [Fact]

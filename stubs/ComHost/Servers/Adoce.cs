@@ -53,6 +53,7 @@ namespace ComHost.Servers
         internal SqliteConnection Db;
         internal SqliteTransaction Transaction;
         readonly Errors errors = new Errors();
+        Properties properties;
 
         public virtual string Version { get { return "3.1"; } }
         public int Attributes { get; set; }
@@ -66,7 +67,7 @@ namespace ComHost.Servers
         public Errors Errors { get { return errors; } }
         public Properties Properties
         {
-            get { return new Properties(new Property("Data Source", DataSource(ConnectionString ?? ""), 1536), new Property("Provider Name", Provider, 512)); }
+            get { return properties = properties ?? new Properties(new Property("Data Source", () => DataSource(ConnectionString ?? ""), 1536), new Property("Provider Name", () => Provider, 512)); }
         }
 
         /// <summary>The file that the connection string names: "Data Source=path;..." or the path alone.</summary>
@@ -211,18 +212,18 @@ namespace ComHost.Servers
     [ComServer(Interface = "Property")]
     public class Property
     {
-        object value;
-        public Property(string name, object value, int attributes) { Name = name; this.value = value; Attributes = attributes; }
+        Func<object> value;
+        public Property(string name, Func<object> value, int attributes) { Name = name; this.value = value; Attributes = attributes; }
         public string Name { get; private set; }
         public int Attributes { get; set; }
-        public int Type { get { return value == null ? 0 : Ado.TypeOf(value.GetType()) == 202 ? 8 : Ado.TypeOf(value.GetType()); } }
+        public int Type { get { return Value == null ? 0 : Ado.TypeOf(Value.GetType()) == 202 ? 8 : Ado.TypeOf(Value.GetType()); } }
         public object Value
         {
-            get { return value; }
+            get { return value(); }
             set
             {
                 if ((Attributes & 1024) == 0) throw new Fault(Ado.adErrIllegalOperation, "Operation is not allowed in this context.");
-                this.value = value;
+                this.value = () => value;
             }
         }
     }
@@ -297,6 +298,7 @@ namespace ComHost.Servers
         object[] buffer;
         Connection connection;
         object filter = 0;
+        Properties properties;
 
         public int CursorType { get; set; } = 0;
         public int LockType { get; set; } = 1;
@@ -312,7 +314,7 @@ namespace ComHost.Servers
         public Fields Fields { get { return new Fields(this); } }
         public Properties Properties
         {
-            get { return new Properties(new Property("Bookmarkable", true, 512), new Property("Updatability", Table != null ? 7 : 0, 512)); }
+            get { return properties = properties ?? new Properties(new Property("Bookmarkable", () => true, 512), new Property("Updatability", () => Table != null ? 7 : 0, 512)); }
         }
 
         public object ActiveConnection
@@ -456,6 +458,8 @@ namespace ComHost.Servers
             return false;
         }
 
+        public void RollbackTrans() { Check(); connection.RollbackTrans(); }
+
         public void MoveFirst() { Check(); Settle(); pos = 0; }
         public void MoveLast() { Check(); Settle(); pos = view.Count - 1; if (pos < 0) pos = 0; }
 
@@ -511,7 +515,7 @@ namespace ComHost.Servers
 
         public bool Supports(int cursorOptions)
         {
-            int supported = 256 | 512 | 8192 | 16384 | 524288 | (Table != null ? 16778240 | 16779264 | 16809984 : 0);
+            int supported = 256 | 512 | 8192 | 16384 | 524288 | (Table != null ? 16778240 | 16779264 | 16809984 | 4194304 | 8388608 : 0);
             return (cursorOptions & ~supported) == 0;
         }
 
@@ -524,6 +528,40 @@ namespace ComHost.Servers
             for (; i >= 0 && i < view.Count; i += searchDirection)
                 if (!view[i].Deleted && test(n => Get(view[i].Values, n))) break;
             pos = Math.Max(-1, Math.Min(view.Count, i));
+        }
+
+        /// <summary>The rows take the order of the SQLite index that Index names; the current row becomes the one whose
+        /// key matches keyValues as seekOption asks (1 first equal, 2 last equal, 4 first at or after, 8 first after,
+        /// 16 last at or before, 32 last before), or EOF when none does.</summary>
+        public void Seek(object keyValues, int seekOption = 1)
+        {
+            Check();
+            Settle();
+            var key = connection.Guard(() =>
+            {
+                var names = new List<string>();
+                using (var cmd = connection.Command("SELECT name FROM pragma_index_info(@p0) ORDER BY seqno", Index))
+                using (var reader = cmd.ExecuteReader()) while (reader.Read()) names.Add(reader.GetString(0));
+                return names;
+            });
+            if (Table == null || key.Count == 0) throw Ado.ItemNotFound();
+            object[] values = keyValues is Array ? ((Array)keyValues).Cast<object>().ToArray() : new[] { keyValues };
+            Func<Row, object[]> keyOf = r => key.Select(n => Get(r.Values, n)).ToArray();
+            Comparison<object[]> compare = (a, b) => a.Zip(b, Criteria.Compare).FirstOrDefault(c => c != 0);
+            view = view.OrderBy(keyOf, Comparer<object[]>.Create(compare)).ToList();
+            int[] order = view.Select(r => compare(keyOf(r), values)).ToArray();
+            int i;
+            switch (seekOption)
+            {
+                case 1: i = Array.FindIndex(order, c => c == 0); break;
+                case 2: i = Array.FindLastIndex(order, c => c == 0); break;
+                case 4: i = Array.FindIndex(order, c => c >= 0); break;
+                case 8: i = Array.FindIndex(order, c => c > 0); break;
+                case 16: i = Array.FindLastIndex(order, c => c <= 0); break;
+                case 32: i = Array.FindLastIndex(order, c => c < 0); break;
+                default: throw new Fault(Ado.adErrInvalidArgument, "Arguments are of the wrong type, are out of acceptable range, or are in conflict with one another.");
+            }
+            pos = i < 0 ? view.Count : i;
         }
 
         /// <summary>Rows from the current one on, as [field, row], the current row left after the last one read.</summary>
