@@ -359,6 +359,16 @@ public class ChartTypeTests
 				// drawn first, the second group keeps its axis
 				chart.ChartGroups[1].DrawingOrder = 0;
 			}
+		// saved drawn first and loaded, each group comes back on its own axis
+		chart.ChartGroups[1].DrawingOrder = 0;
+		C1Chart loaded = NewChart(Chart2DTypeEnum.XYPlot);
+		loaded.ChartArea.AxisY2.Visible = true;
+		loaded.LoadChartFromString(chart.SaveChartToString());
+		using (Draw(loaded))
+		{
+			Assert.Equal(200, loaded.ChartArea.AxisY2.Max);
+			Assert.Equal(2, loaded.ChartArea.AxisY.Max);
+		}
 	}
 
 	[Fact]

@@ -13,11 +13,12 @@ namespace C1.Win.C1Chart
 		{
 		}
 		/// <summary>
-		/// Copies references only; the groups are shared with the live collection, not cloned.
+		/// Copies references only, in the order the groups were made (each on its own Y axis); the
+		/// groups are shared with the live collection, not cloned.
 		/// </summary>
 		internal ChartGroupsCollectionForSerialization(ChartGroupsCollection groups) : base()
 		{
-			foreach(ChartGroup group in groups)
+			foreach(ChartGroup group in groups.m_byAxis)
 				InnerList.Add(group);
 		}
 		
