@@ -71,7 +71,7 @@ namespace C1.Win.C1Chart
 				StyleContext ctx = Context(chart);
 				foreach (NamedStyle ns in bag.m_styles) ns.Apply(ctx);
 				for (int i = 0; i < bag.m_groups.Count && i < chart.ChartGroups.Count; i++)
-					((ChartGroup)chart.ChartGroups.ChartGroupsCollection.m_byAxis[i]).fromOther(bag.m_groups[i]);
+					((ChartGroup)chart.ChartGroups.m_groups.m_byAxis[i]).fromOther(bag.m_groups[i]);
 				live.fromOther(bag.m_labels);
 			}
 			finally { chart.Repaint = repaint; }

@@ -104,7 +104,9 @@ namespace C1.Win.C1Chart
 
 		static Chart2DTypeEnum AreaKind(C1Chart c) { return AreaGroup(c).ChartType; }
 
-		internal static bool IsCircular(C1Chart c) { Chart2DTypeEnum k = AreaKind(c); return k == Chart2DTypeEnum.Polar || k == Chart2DTypeEnum.Radar; }
+		internal static bool IsCircular(C1Chart c) { return IsCircular(AreaGroup(c)); }
+		/// <summary>Whether group cg is drawn on the circle (polar or radar).</summary>
+		static bool IsCircular(ChartGroup cg) { return cg.ChartType == Chart2DTypeEnum.Polar || cg.ChartType == Chart2DTypeEnum.Radar; }
 		internal static bool IsCartesian(C1Chart c) { return !IsCircular(c) && AreaKind(c) != Chart2DTypeEnum.Pie; }
 
 		/// <summary>Where the back of a 3D plot lies from its front: Depth pixels turned by Rotation (sideways) and Elevation (up).</summary>
@@ -392,9 +394,6 @@ namespace C1.Win.C1Chart
 
 		/// <summary>Where Y lies along the radius: 0 at the centre (axis minimum), 1 on the circle.</summary>
 		double RadiusFraction(double y) { double f = m_y.Fraction(y); return double.IsNaN(f) ? 0 : Math.Max(0, Math.Min(1, f)); }
-
-		/// <summary>Whether group cg is drawn on the circle (polar or radar).</summary>
-		static bool IsCircular(ChartGroup cg) { return cg.ChartType == Chart2DTypeEnum.Polar || cg.ChartType == Chart2DTypeEnum.Radar; }
 
 		/// <summary>The client point of data (x, y) on the circle: x the angle from the start (degrees or radians as set), y along the radius.</summary>
 		PointF CircularPoint(double x, double y)

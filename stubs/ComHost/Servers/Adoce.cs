@@ -216,7 +216,7 @@ namespace ComHost.Servers
         public Property(string name, Func<object> value, int attributes) { Name = name; this.value = value; Attributes = attributes; }
         public string Name { get; private set; }
         public int Attributes { get; set; }
-        public int Type { get { return Value == null ? 0 : Ado.TypeOf(Value.GetType()) == 202 ? 8 : Ado.TypeOf(Value.GetType()); } }
+        public int Type { get { object v = Value; return v == null ? 0 : Ado.TypeOf(v.GetType()) == 202 ? 8 : Ado.TypeOf(v.GetType()); } }
         public object Value
         {
             get { return value(); }

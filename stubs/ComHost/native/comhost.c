@@ -28,7 +28,7 @@ static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
 static void load(void)
 {
     pthread_mutex_lock(&lock);
-    if (!table[0] && !filled) {
+    if (!filled) {
         MonoDomain *domain = mono_domain_get();
         MonoAssemblyName *name = mono_assembly_name_new("ComHost");
         MonoAssembly *assembly = mono_assembly_loaded(name);
@@ -54,7 +54,7 @@ static void load(void)
 
 static P call(int slot, P a, P b, P c, P d, P e, P f)
 {
-    if (!table[0] && !filled) load();
+    if (!filled) load();
     slot_fn fn = table[0] ? table[slot] : NULL;
     return fn ? fn(a, b, c, d, e, f) : (P)(int)0x80004005;
 }
