@@ -2,6 +2,7 @@
 // Usage: mono MediaPlayerExample.exe [media file]   (without one, a 5 s silent wave file is made)
 using System;
 using System.IO;
+using System.Reflection;
 using System.Windows.Forms;
 using Selmelin.WMPCE;
 
@@ -21,7 +22,11 @@ static class Program
         foreach (var b in new[] { "Play", "Pause", "Stop" })
         {
             var button = new Button { Text = b, Left = x, Top = 215, Width = 70 };
-            button.Click += (s, e) => typeof(MediaPlayer).GetMethod(b, Type.EmptyTypes).Invoke(player, null);
+            button.Click += (s, e) =>
+            {
+                try { typeof(MediaPlayer).GetMethod(b, Type.EmptyTypes).Invoke(player, null); }
+                catch (TargetInvocationException) { MessageBox.Show(form, player.ErrorDescription, form.Text); }
+            };
             form.Controls.Add(button);
             x += 75;
         }

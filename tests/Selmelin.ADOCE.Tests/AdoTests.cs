@@ -181,6 +181,8 @@ public class AdoTests : IDisposable
             Assert.Equal(4, rs.Fields["id"].Value);
             rs.Seek(new object[] { "o" }, AdoSeekEnum.adSeekBeforeEQ);
             Assert.Equal(4, rs.Fields["id"].Value);
+            rs.Seek(new object[] { "ink" }, AdoSeekEnum.adSeekBeforeEQ);
+            Assert.Equal(2, rs.Fields["id"].Value);
             rs.Seek(new object[] { "zz" });
             Assert.True(rs.EOF);
             rs.Seek(new object[] { "a" }, AdoSeekEnum.adSeekBefore);

@@ -532,7 +532,7 @@ namespace ComHost.Servers
 
         /// <summary>The rows take the order of the SQLite index that Index names; the current row becomes the one whose
         /// key matches keyValues as seekOption asks (1 first equal, 2 last equal, 4 first at or after, 8 first after,
-        /// 16 last at or before, 32 last before), or EOF when none does.</summary>
+        /// 16 first equal or else last before, 32 last before), or EOF when none does.</summary>
         public void Seek(object keyValues, int seekOption = 1)
         {
             Check();
@@ -557,7 +557,7 @@ namespace ComHost.Servers
                 case 2: i = Array.FindLastIndex(order, c => c == 0); break;
                 case 4: i = Array.FindIndex(order, c => c >= 0); break;
                 case 8: i = Array.FindIndex(order, c => c > 0); break;
-                case 16: i = Array.FindLastIndex(order, c => c <= 0); break;
+                case 16: i = Array.FindIndex(order, c => c == 0); if (i < 0) i = Array.FindLastIndex(order, c => c < 0); break;
                 case 32: i = Array.FindLastIndex(order, c => c < 0); break;
                 default: throw new Fault(Ado.adErrInvalidArgument, "Arguments are of the wrong type, are out of acceptable range, or are in conflict with one another.");
             }
