@@ -1882,10 +1882,8 @@ namespace C1.Win.C1ChartBase
 					// marker point. Negating amt flips the triangle upside down. For size 12 the
 					// vertices are (0,-8), (7,4) and (-7,4).
 					m_points = new Point[]{new Point(0, -(amt+amt)), new Point(rt3, amt), new Point(-rt3, amt)};
-					// For an inverted triangle amt is negative here, so actualSize comes out
-					// negative. With size 12 that is 3 * -4 + 1 = -11, against 13 for the upright
-					// one.
-					m_actualSize = 3 * amt + 1;
+					// For an inverted triangle amt is negative here, so its magnitude is used.
+					m_actualSize = 3 * Math.Abs(amt) + 1;
 				}
 
 				// draw it in pixel coords
