@@ -1,4 +1,5 @@
 using System.ComponentModel;
+using System.Configuration;
 using System.Data;
 using System.Data.SqlClient;
 using System.Web;
@@ -50,7 +51,7 @@ namespace PdaData
 		public DataSet GetAuthors() 
 		{
 			SqlDataAdapter cmdA = new SqlDataAdapter
-				("SELECT au_id, au_fname, au_lname FROM Authors", "Server=localhost; Database=Pubs; User ID=sa; Password=YOUR_PASSWORD");
+				("SELECT au_id, au_fname, au_lname FROM Authors", ConfigurationManager.ConnectionStrings["Pubs"].ConnectionString);
 			DataSet dsAuthors = new DataSet();
 			// Fill opens and closes the connection itself because it starts closed; the result
 			// table is named "Authors", which callers use to look it up.
