@@ -60,7 +60,7 @@ namespace Selmelin.WMPCE
 			}
 
 			// If we don't have a file name, the control won't recompose
-			if ((properties["FileName"] as string).Length == 0)
+			if ((properties["FileName"] as string) == null || (properties["FileName"] as string).Length == 0)
 			{
 				// An empty FileName is not written back, because the control won't recompose with
 				// one. All other names are restored even when their value is empty or false.
