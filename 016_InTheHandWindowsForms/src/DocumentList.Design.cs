@@ -92,10 +92,13 @@ namespace InTheHand.Windows.Forms
         {
             // The resource name must match the embedded bitmap's manifest name exactly; if it does
             // not, no stream is found and the preview cannot be built.
-            Bitmap BMP = new Bitmap(Assembly.GetExecutingAssembly().GetManifestResourceStream("InTheHand.Windows.Forms.Preview.bmp"));
-            // The drawn area is 240 by 268, the same as the size set in the constructor, so a
-            // control at its default size shows the whole preview.
-            e.Graphics.DrawImageUnscaled(BMP, 0, 0, 240, 268);
+            using (System.IO.Stream previewStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("InTheHand.Windows.Forms.Preview.bmp"))
+            using (Bitmap BMP = new Bitmap(previewStream))
+            {
+                // The drawn area is 240 by 268, the same as the size set in the constructor, so a
+                // control at its default size shows the whole preview.
+                e.Graphics.DrawImageUnscaled(BMP, 0, 0, 240, 268);
+            }
             e.Graphics.Dispose();
             e.Dispose();
         }
