@@ -183,7 +183,9 @@ namespace InTheHand
 			string hintPath = @"CompactFrameworkSDK\v1.0.5000\Windows CE" + @"\";
 			
 			//Get the Visual Studio Install Path
-			string vs7dir = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Microsoft\VisualStudio\7.1\InstalledProducts\Smart Device Extensions").GetValue("VS7InstallDir").ToString();
+			RegistryKey sdeKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Microsoft\VisualStudio\7.1\InstalledProducts\Smart Device Extensions");
+			if (sdeKey == null) return;
+			string vs7dir = sdeKey.GetValue("VS7InstallDir").ToString();
 
 			//Target Directory
 			string destdir = vs7dir + hintPath;

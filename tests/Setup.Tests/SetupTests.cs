@@ -148,5 +148,14 @@ namespace Setup.Tests
 			Assert.Equal(new[] { "Visual Studio 2003 Not Found" }, Run("/CtlInstall"));
 			Assert.False(File.Exists(Sdk + "/InTheHand.dll"));
 		}
+
+		[Fact]
+		public void UninstallWithoutTheVisualStudioKeyStillRemovesTheXsl()
+		{
+			Run("/Install");
+			Registry.LocalMachine.DeleteSubKeyTree(VsKey);
+			Run("/Uninstall");
+			Assert.False(File.Exists(Addons + "/InTheHand.xsl"));
+		}
 	}
 }
