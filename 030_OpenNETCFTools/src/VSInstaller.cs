@@ -21,13 +21,13 @@ namespace OpenNETCF.Tools
 				ShowUsage();
 				return;
 			}
-			// Only the first argument picks the action. -i and -sp take a directory from the
-			// second argument.
+			// Only the first argument picks the action. -sp takes a directory from the second
+			// argument, and -i an optional one that defaults to the program's folder.
 			switch (args[0].ToLower())
 			{
 				case "-i":
 				case "/i":
-					AddToToolBox(args[1]);
+					AddToToolBox(args.Length > 1 ? args[1] : AppDomain.CurrentDomain.BaseDirectory);
 					break;
 				case "-u":
 				case "/u":

@@ -87,6 +87,8 @@ namespace VSInstaller.Tests
 			Assert.Contains("Error: ", output);
 			Assert.DoesNotContain("Object reference", output);
 			Assert.Contains("Press ENTER to quit.", output);
+			// -i alone, as the usage text shows it
+			Assert.Contains("Performing post-install configuration...", Run("-i"));
 		}
 
 		[Fact]
