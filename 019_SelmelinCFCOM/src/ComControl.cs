@@ -96,18 +96,18 @@ namespace Selmelin.CFCOM
                     this._captured = GetCapture();
                     this.Capture = false;
                     
-                    IntPtr hWnd = IntPtr.Zero;
+                    IntPtr hObject = IntPtr.Zero;
                     // On success the bridge fills in the hosted window handle and an object
                     // handle.
-                    int hr = ComNativeBridge.LookupMemberOut(this._captured, value, out this._hwnd, out hWnd);
+                    int hr = ComNativeBridge.CreateControl(this._captured, value, out this._hwnd, out hObject);
 
                     if (hr >= 0)
                     {
-                        // Handed to the ComObject before ShutdownRef is called on the local copy.
+                        // Handed to the ComObject before Release is called on the local copy.
                         // Event subscriptions already held by the ComObject are attached at this
                         // point.
-                        this._comObject.Handle = hWnd;
-                        ComNativeBridge.ShutdownRef(hWnd);
+                        this._comObject.Handle = hObject;
+                        ComNativeBridge.Release(hObject);
                         this._progid = value;
                     }
                     else

@@ -17,7 +17,7 @@ namespace Selmelin.CFCOM
         {
             // Throws NullReferenceException for a null collection and ComException when the bridge
             // fails.
-            int hr = ComNativeBridge.ResolveInterface(collection.Handle, out this._hEnumObject);
+            int hr = ComNativeBridge.NewEnum(collection.Handle, out this._hEnumObject);
             if (hr < 0)
             {
                 throw new ComException(hr);
@@ -57,7 +57,7 @@ namespace Selmelin.CFCOM
             {
                 // Released even from the finalizer. Zeroing the handle makes a second Dispose a
                 // no-op for it.
-                ComNativeBridge.ShutdownRef(this._hEnumObject);
+                ComNativeBridge.Release(this._hEnumObject);
                 this._hEnumObject = IntPtr.Zero;
             }
             this._value = null;
@@ -69,7 +69,7 @@ namespace Selmelin.CFCOM
         public virtual void Reset()
         {
             // Throws before the current item is touched, so on failure Current keeps its value.
-            int hr = ComNativeBridge.ReleaseInterface(this._hEnumObject);
+            int hr = ComNativeBridge.EnumReset(this._hEnumObject);
             if (hr < 0)
             {
                 throw new ComException(hr);
@@ -98,7 +98,7 @@ namespace Selmelin.CFCOM
 
             try
             {
-                int hr = ComNativeBridge.ResolveHandle(this._hEnumObject, out hValue);
+                int hr = ComNativeBridge.EnumNext(this._hEnumObject, out hValue);
                 // A success result with a zero handle marks the end of the collection.
                 if (hr >= 0 && hValue != IntPtr.Zero)
                 {

@@ -92,7 +92,7 @@ namespace Selmelin.CFCOM
             IntPtr hParams  = IntPtr.Zero;
             IntPtr hResult  = IntPtr.Zero;
             IntPtr hExcep   = IntPtr.Zero;
-            IntPtr hRefExcep = IntPtr.Zero;
+            IntPtr hRefParam = IntPtr.Zero;
 
             try
             {
@@ -123,16 +123,16 @@ namespace Selmelin.CFCOM
                                 {
                                     // Only OutParameter slots are read back, by position. Other
                                     // arguments are never changed.
-                                    ComNativeBridge.InvokeWithIntOut(hParams, i, out hRefExcep);
-                                    if (hRefExcep != IntPtr.Zero)
+                                    ComNativeBridge.GetElement(hParams, i, out hRefParam);
+                                    if (hRefParam != IntPtr.Zero)
                                     {
                                         object value = null;
-                                        ComNativeBridge.UnwrapVariant(hRefExcep, out value);
+                                        ComNativeBridge.UnwrapVariant(hRefParam, out value);
                                         ((OutParameter) parameters[i]).Value = value;
-                                        ComNativeBridge.DisposeHandle(hRefExcep);
+                                        ComNativeBridge.DisposeHandle(hRefParam);
                                         // Zeroed after disposal so the finally block does not
                                         // release it twice.
-                                        hRefExcep = IntPtr.Zero;
+                                        hRefParam = IntPtr.Zero;
                                     }
                                 }
                             }
@@ -159,7 +159,7 @@ namespace Selmelin.CFCOM
             finally
             {
                 // Every handle is released whether the call succeeds or throws.
-                if (hRefExcep != IntPtr.Zero) ComNativeBridge.DisposeHandle(hRefExcep);
+                if (hRefParam != IntPtr.Zero) ComNativeBridge.DisposeHandle(hRefParam);
                 if (hExcep    != IntPtr.Zero) ComNativeBridge.DisposeHandle(hExcep);
                 if (hResult   != IntPtr.Zero) ComNativeBridge.DisposeHandle(hResult);
                 if (hParams   != IntPtr.Zero) ComNativeBridge.DisposeHandle(hParams);
@@ -203,14 +203,14 @@ namespace Selmelin.CFCOM
                 
                 if (value != IntPtr.Zero)
                 {
-                    ComNativeBridge.DisconnectRef(value);
+                    ComNativeBridge.AddRef(value);
                     this._objHandle = value;
                     
                     // Subscribers added before an object existed get their event window attached
                     // now.
                     if (this._comEvent != null)
                     {
-                        this.EnablePointer();
+                        this.ConnectEvents();
                     }
                 }
             }
@@ -244,7 +244,7 @@ namespace Selmelin.CFCOM
 
                     if (this._comEvent != null)
                     {
-                        this.EnablePointer();
+                        this.ConnectEvents();
                     }
                 }
             }
@@ -260,7 +260,7 @@ namespace Selmelin.CFCOM
                 // The event window is attached only for the first subscriber.
                 if (this._comEvent == null)
                 {
-                    this.EnablePointer();
+                    this.ConnectEvents();
                 }
 
                 // Removing before adding keeps the same delegate from being subscribed twice.
@@ -274,7 +274,7 @@ namespace Selmelin.CFCOM
                 // Dropping the last subscriber detaches the event window.
                 if (this._comEvent == null)
                 {
-                    this.DisablePointer(false);
+                    this.DisconnectEvents(false);
                 }
             }
         }
@@ -295,21 +295,21 @@ namespace Selmelin.CFCOM
         {
             // Must run while _objHandle is still set, because detaching passes the handle together
             // with the cookie.
-            this.DisablePointer(calledFromFinalizer);
+            this.DisconnectEvents(calledFromFinalizer);
             
             if (this._objHandle != IntPtr.Zero)
             {
-                ComNativeBridge.ShutdownRef(this._objHandle);
+                ComNativeBridge.Release(this._objHandle);
             }
 
             this._objHandle = IntPtr.Zero;
             this._progid    = String.Empty;
         }
 
-        private void EnablePointer()
+        private void ConnectEvents()
         {
             // Keeps a single event window per object.
-            this.DisablePointer(false);
+            this.DisconnectEvents(false);
 
             if (this._objHandle != IntPtr.Zero)
             {
@@ -317,10 +317,10 @@ namespace Selmelin.CFCOM
                 // subscribers remain.
                 this._hWnd = new ComEventWindow(this);
 
-                int hr = ComNativeBridge.GetTypeFlagsOut(this._objHandle, this._hWnd.Hwnd, out this._cookie);
+                int hr = ComNativeBridge.Advise(this._objHandle, this._hWnd.Hwnd, out this._cookie);
 
                 // On failure the subscription is kept but no events arrive. _hWnd is cleared, so
-                // DisablePointer skips the bridge call.
+                // DisconnectEvents skips the bridge call.
                 if (hr < 0)
                 {
                     this._hWnd.Dispose();
@@ -330,11 +330,11 @@ namespace Selmelin.CFCOM
             }
         }
 
-        private void DisablePointer(bool calledFromFinalizer)
+        private void DisconnectEvents(bool calledFromFinalizer)
         {
             if (this._hWnd != null)
             {
-                ComNativeBridge.SetFlagsValue(this._objHandle, this._cookie);
+                ComNativeBridge.Unadvise(this._objHandle, this._cookie);
 
                 // From a finalizer the managed window is left to its own finalizer.
                 if (!calledFromFinalizer)
@@ -488,7 +488,7 @@ namespace Selmelin.CFCOM
                                 ComNativeBridge.WrapVariant(parameters[i], out hParam);
                                 if (hParam != IntPtr.Zero)
                                 {
-                                    ComNativeBridge.InvokeWithInt(m.LParam, i, hParam);
+                                    ComNativeBridge.PutElement(m.LParam, i, hParam);
                                     ComNativeBridge.DisposeHandle(hParam);
                                 }
                             }
@@ -509,7 +509,7 @@ namespace Selmelin.CFCOM
                         ComNativeBridge.WrapVariant(hr, out hError);
                         if (hError != IntPtr.Zero)
                         {
-                            ComNativeBridge.InvokeWithInt(m.WParam, 1, hError);
+                            ComNativeBridge.PutElement(m.WParam, 1, hError);
                             ComNativeBridge.DisposeHandle(hError);
                         }
                         
@@ -518,7 +518,7 @@ namespace Selmelin.CFCOM
                         ComNativeBridge.WrapVariant(msg, out hMessage);
                         if (hMessage != IntPtr.Zero)
                         {
-                            ComNativeBridge.InvokeWithInt(m.WParam, 2, hMessage);
+                            ComNativeBridge.PutElement(m.WParam, 2, hMessage);
                             ComNativeBridge.DisposeHandle(hMessage);
                         }
 

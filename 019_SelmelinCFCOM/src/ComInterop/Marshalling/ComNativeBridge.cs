@@ -120,7 +120,7 @@ namespace ComInterop.Marshalling
 		private static extern int O_Dispose(IntPtr handle);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#6")]
-		private static extern int O_GetElement(IntPtr array, int[] indeces, int indecesLength, IntPtr variant);
+		private static extern int O_PutElement(IntPtr array, int[] indeces, int indecesLength, IntPtr variant);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#7")]
 		private static extern int O_GetElement(IntPtr array, int[] indeces, int indecesLength, out IntPtr variant);
@@ -132,37 +132,37 @@ namespace ComInterop.Marshalling
 		private static extern int O_Invoke(IntPtr iDispatch, string name, ushort flags, IntPtr arguments, out IntPtr result, out IntPtr exceptionInfo);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#10")]
-		private static extern int O_GetProperty(IntPtr iDispatch, out IntPtr result);
+		private static extern int O_NewEnum(IntPtr iDispatch, out IntPtr enumerator);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#11")]
-		private static extern int O_EnumerateEvents(IntPtr iDispatch, out IntPtr iDispatchEvents);
+		private static extern int O_EnumNext(IntPtr enumerator, out IntPtr item);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#12")]
-		private static extern int O_ReleaseInterface(IntPtr iDispatch);
+		private static extern int O_EnumReset(IntPtr enumerator);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#13")]
-		private static extern int O_RemoveEvent(IntPtr iDispatchEvents);
+		private static extern int O_AddRef(IntPtr iDispatch);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#14")]
-		private static extern int O_ReleaseDispatch(IntPtr iDispatch);
+		private static extern int O_Release(IntPtr iDispatch);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#15")]
 		private static extern int O_GetErrorString(int hr, out IntPtr description);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#16")]
-		private static extern int O_EventGetID(IntPtr iDispatchEvents, IntPtr iDispatch, out uint id);
+		private static extern int O_Advise(IntPtr iDispatch, IntPtr hwnd, out uint cookie);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#17")]
-		private static extern int O_EventRegister(IntPtr iDispatchEvents, uint id);
+		private static extern int O_Unadvise(IntPtr iDispatch, uint cookie);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#18")]
-		private static extern int O_CreateEvent(IntPtr eventClass, string procName, out IntPtr iDispatchEvent, out IntPtr eventHandle);
+		private static extern int O_CreateControl(IntPtr parent, string progID, out IntPtr hwnd, out IntPtr iDispatch);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#19")]
-		private static extern int O_DispatchGetIDsOfNames(IntPtr iDispatch, out IntPtr GUID, IntPtr name);
+		private static extern int O_GetInterface(IntPtr iDispatch, out IntPtr name, IntPtr iid);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#19")]
-		private static extern int O_DispatchGetIDsOfNames(IntPtr iDispatch, IntPtr GUID, byte[] iid);
+		private static extern int O_GetInterface(IntPtr iDispatch, IntPtr name, byte[] iid);
 
 		[DllImport("Selmelin.CFCOM.1632.dll", EntryPoint = "#20")]
 		private static extern int O_RegisterName(string name);
@@ -180,24 +180,24 @@ namespace ComInterop.Marshalling
 		}
 
 		/// <summary>
-		/// Reads one element of a one-dimensional array variant into memory the caller supplies.
+		/// Sets one element of a one-dimensional array variant to the given variant.
 		/// The index goes to the native side as a one-entry index array.
 		/// </summary>
-		internal static int InvokeWithInt(IntPtr arrayVariant, int index, IntPtr dataPtr)
+		internal static int PutElement(IntPtr arrayVariant, int index, IntPtr element)
 		{
 			int[] indeces = new int[1];
 			indeces[0] = index;
-			return O_GetElement(arrayVariant, indeces, 1, dataPtr);
+			return O_PutElement(arrayVariant, indeces, 1, element);
 		}
 		/// <summary>
-		/// Like InvokeWithInt, but uses ordinal #7, which hands back a variant pointer instead of
-		/// filling caller memory.
+		/// Like PutElement, but uses ordinal #7, which hands back a new variant holding the element
+		/// instead of setting it.
 		/// </summary>
-		internal static int InvokeWithIntOut(IntPtr arrayVariant, int index, out IntPtr dataPtr)
+		internal static int GetElement(IntPtr arrayVariant, int index, out IntPtr element)
 		{
 			int[] indeces = new int[1];
 			indeces[0] = index;
-			return O_GetElement(arrayVariant, indeces, 1, out dataPtr);
+			return O_GetElement(arrayVariant, indeces, 1, out element);
 		}
 
 		internal static int OpenByName(string progID, out IntPtr iDispatch)
@@ -210,29 +210,29 @@ namespace ComInterop.Marshalling
 			return O_Invoke(iDispatch, name, flags, parameters, out retVal, out excepInfo);
 		}
 
-		internal static int ResolveInterface(IntPtr iDispatch, out IntPtr retVal)
+		internal static int NewEnum(IntPtr iDispatch, out IntPtr enumerator)
 		{
-			return O_GetProperty(iDispatch, out retVal);
+			return O_NewEnum(iDispatch, out enumerator);
 		}
 
-		internal static int ResolveHandle(IntPtr iDispatch, out IntPtr iDispatchEvents)
+		internal static int EnumNext(IntPtr enumerator, out IntPtr item)
 		{
-			return O_EnumerateEvents(iDispatch, out iDispatchEvents);
+			return O_EnumNext(enumerator, out item);
 		}
 
-		internal static int ReleaseInterface(IntPtr iDispatch)
+		internal static int EnumReset(IntPtr enumerator)
 		{
-			return O_ReleaseInterface(iDispatch);
+			return O_EnumReset(enumerator);
 		}
 
-		internal static int DisconnectRef(IntPtr iDispatchEvents)
+		internal static int AddRef(IntPtr iDispatch)
 		{
-			return O_RemoveEvent(iDispatchEvents);
+			return O_AddRef(iDispatch);
 		}
 
-		internal static int ShutdownRef(IntPtr iDispatch)
+		internal static int Release(IntPtr iDispatch)
 		{
-			return O_ReleaseDispatch(iDispatch);
+			return O_Release(iDispatch);
 		}
 
 		/// <summary>
@@ -254,19 +254,19 @@ namespace ComInterop.Marshalling
 			return description;
 		}
 
-		internal static int GetTypeFlagsOut(IntPtr iDispatchEvents, IntPtr iDispatch, out uint id)
+		internal static int Advise(IntPtr iDispatch, IntPtr hwnd, out uint cookie)
 		{
-			return O_EventGetID(iDispatchEvents, iDispatch, out id);
+			return O_Advise(iDispatch, hwnd, out cookie);
 		}
 
-		internal static int SetFlagsValue(IntPtr iDispatchEvents, uint id)
+		internal static int Unadvise(IntPtr iDispatch, uint cookie)
 		{
-			return O_EventRegister(iDispatchEvents, id);
+			return O_Unadvise(iDispatch, cookie);
 		}
 
-		internal static int LookupMemberOut(IntPtr eventClass, string procName, out IntPtr iDispatchEvent, out IntPtr eventHandle)
+		internal static int CreateControl(IntPtr parent, string progID, out IntPtr hwnd, out IntPtr iDispatch)
 		{
-			return O_CreateEvent(eventClass, procName, out iDispatchEvent, out eventHandle);
+			return O_CreateControl(parent, progID, out hwnd, out iDispatch);
 		}
 
 		/// <summary>
@@ -276,7 +276,7 @@ namespace ComInterop.Marshalling
 		internal static string ReadBstr(IntPtr iDispatch)
 		{
 			IntPtr unmanaged = IntPtr.Zero;
-			O_DispatchGetIDsOfNames(iDispatch, out unmanaged, IntPtr.Zero);
+			O_GetInterface(iDispatch, out unmanaged, IntPtr.Zero);
 			string name = null;
 			if(unmanaged != IntPtr.Zero)
 			{
@@ -297,7 +297,7 @@ namespace ComInterop.Marshalling
 		internal static Guid ReadGuid(IntPtr iDispatch)
 		{			
 			byte[] iid = new byte[16];
-			O_DispatchGetIDsOfNames(iDispatch, IntPtr.Zero, iid);
+			O_GetInterface(iDispatch, IntPtr.Zero, iid);
 			Guid result = new Guid(iid);
 			if(result.Equals(Guid.Empty))
 			{
@@ -427,7 +427,7 @@ namespace ComInterop.Marshalling
 				res = WrapVariant(a.GetValue(index), out element);
 				if(res >= 0)
 				{
-					res = O_GetElement(variant, index, index.Length, element);
+					res = O_PutElement(variant, index, index.Length, element);
 					O_Dispose(element);
 				}
 			}
