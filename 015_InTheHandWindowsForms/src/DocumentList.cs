@@ -257,7 +257,7 @@ namespace InTheHand.Windows.Forms
 				if (m_active)
 				{
 					Message m = new Message();
-					m.Msg = 0x666;
+					m.Msg = (int)DLM.DLM_GETFILTERINDEX;
 					m.HWnd = doclisthWnd;
 					MessageWindow.SendMessage(ref m);
 
@@ -270,7 +270,7 @@ namespace InTheHand.Windows.Forms
 				if (m_active)
 				{
 					Message m = new Message();
-					m.Msg = 0x659;
+					m.Msg = (int)DLM.DLM_SETFILTERINDEX;
 					m.WParam = (IntPtr)(value - 1);
 					m.HWnd = doclisthWnd;
 					MessageWindow.SendMessage(ref m);
