@@ -100,7 +100,7 @@ namespace Selmelin.CFCOM
 
                 // All arguments travel as one wrapped array. OutParameter slots are read back by
                 // the same index after the call.
-                int hr = ComNativeBridge.WrapVariant((object) parameters, out hParams);
+                int hr = ComNativeBridge.WrapVariant(parameters, out hParams);
 
                 if (hr >= 0)
                 {

@@ -361,7 +361,7 @@ namespace ComInterop.Marshalling
 								null);
 							if(info != null)
 							{
-								o = (ComObject)info.Invoke(new object[]{((IntPtr)dispatch).ToInt32()});
+								o = (ComObject)info.Invoke(new object[]{dispatch.ToInt32()});
 							}
 						}
 					}
