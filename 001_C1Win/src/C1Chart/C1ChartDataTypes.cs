@@ -1193,7 +1193,7 @@ namespace C1.Win.C1Chart
 		}
 		internal double fromDecimal(decimal dc)
 		{
-			Double d = (double) Decimal.ToDouble(dc);
+			Double d = Decimal.ToDouble(dc);
 			return d;
 		}
 	

@@ -1069,7 +1069,7 @@ namespace C1.Win.C1Chart
 				// topmost label under the point wins.
 				for(int i=lc-1;i>=0;i--)
 				{
-					ChartLabel curLabel = ((Label)this[i])._label;
+					ChartLabel curLabel = this[i]._label;
 					if(curLabel != null && curLabel.Visible)
 					{
 						int testval = curLabel.getRegionCode(XCoord,YCoord);
@@ -1105,7 +1105,7 @@ namespace C1.Win.C1Chart
 				// labels are neither drawn nor hit.
 				for(int i=0;i<lc;i++)
 				{
-					Label curLabel = (Label)this[i];
+					Label curLabel = this[i];
 					ChartLabel clab = curLabel._label;
 					if(clab.Visible)
 					{

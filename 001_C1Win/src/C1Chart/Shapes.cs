@@ -200,7 +200,7 @@ namespace C1.Win.C1Chart
 				// Sine of the middle angle, e.g. start 30 and sweep 40 give a middle of 50 degrees
 				// and dist of about 0.766.
 				double a = start + sweep/2f;
-				dist = (float)Math.Sin((double)a*baseChartUtils.toRadian);
+				dist = (float)Math.Sin(a*baseChartUtils.toRadian);
 			}
 			distSta = (float)Math.Sin((double)start*baseChartUtils.toRadian);
 			distEnd = (float)Math.Sin((double)end  *baseChartUtils.toRadian);
@@ -213,8 +213,8 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		public static PointF calcArcPoint(RectangleF rf, float angle)
 		{
-			float cx = (float)rf.Width / 2;
-			float cy = (float)rf.Height / 2;
+			float cx = rf.Width / 2;
+			float cy = rf.Height / 2;
 			float angler = (float)(angle * baseChartUtils.toRadian);
 			float ratio = cx / cy;
 			// Atan only returns -90..90 degrees, so angles between 90 and 270 are moved half a
@@ -222,7 +222,7 @@ namespace C1.Win.C1Chart
 			double p1 = Math.Atan ((double)ratio * Math.Tan(angler));
 			if (angler > Math.PI / 2 && angler <= 3 * Math.PI / 2)
 				p1 += Math.PI;
-			PointF center = new PointF((float)rf.X + cx, (float)rf.Y + cy);
+			PointF center = new PointF(rf.X + cx, rf.Y + cy);
 			PointF pts = new PointF(center.X + cx * (float)Math.Cos(p1), center.Y + cy * (float)Math.Sin(p1));
 			return pts;
 		}

@@ -84,7 +84,7 @@ namespace C1.Win.C1Chart.Designer
 		{
 			// Column order must match setupFromChartDataArray: index 0 is X and index 1 is Y for
 			// PointData. Otherwise the only column is at index 0.
-			editorColumn[] dt = (editorColumn[])frm.editorColumnData;
+			editorColumn[] dt = frm.editorColumnData;
 			ChartDataArray cda = (ChartDataArray)value;
 			if (cda.m_arrayIndex.Equals(ChartPointData._arrayIndexEnum.PointData))
 			{
@@ -169,7 +169,7 @@ namespace C1.Win.C1Chart.Designer
 		{
 			// Columns are read back by position: X, Y, then Y1 to Y3 only if the type set them up.
 			// A 3-column Bubble or HiLo writes Y1 and leaves Y2 and Y3 untouched.
-			editorColumn[] dt = (editorColumn[])frm.editorColumnData;
+			editorColumn[] dt = frm.editorColumnData;
 			ChartDataSeries cds = (ChartDataSeries)value;
 			int n = dt.Length;
 			cds.X.CopyDataIn(dt[0].DataArray);
