@@ -1180,8 +1180,7 @@ namespace C1.Win.C1Chart
                 s = sysPrefix + ts;
             // Type.GetType returns null for a name it cannot resolve, and that null is stored in
             // the data type slot.
-            Type t = Type.GetType(s);
-            return t;
+            return Type.GetType(s);
         }
 
         private void setTypes(ChartPointData cpd)

@@ -187,8 +187,7 @@ namespace C1.Win.C1Chart
         /// </summary>
         internal static double _fromInt32(int i, bool check, bool except)
         {
-            double rc = i;
-            return rc;
+            return i;
         }
 
         /// <summary>
@@ -270,8 +269,7 @@ namespace C1.Win.C1Chart
         /// </summary>
         internal static double _fromInt64(long i, bool check, bool except)
         {
-            double rc = i;
-            return rc;
+            return i;
         }
         
         /// <summary>
@@ -355,8 +353,7 @@ namespace C1.Win.C1Chart
         /// </summary>
         internal static double _fromDateTime(DateTime dt, bool check, bool except)
         {
-            double d = CFDateTime.ToOADate(dt);
-            return d;
+            return CFDateTime.ToOADate(dt);
 		}
         
         internal static decimal _toDecimal(double d, bool check, bool except)
@@ -1151,8 +1148,7 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		internal double fromDateTime(DateTime dt)
 		{
-            double d = CFDateTime.ToOADate(dt);
-            return d;
+            return CFDateTime.ToOADate(dt);
 		}
 		
 		/// <summary>
@@ -1165,8 +1161,7 @@ namespace C1.Win.C1Chart
 		}
 		internal double fromInt32(Int32 i)
 		{
-			double d = (double) i;
-			return d;
+			return (double) i;
 		}
 		
 		/// <summary>
@@ -1179,8 +1174,7 @@ namespace C1.Win.C1Chart
 		}
 		internal double fromInt64(Int64 i)
 		{
-			double d = (double) i;
-			return d;
+			return (double) i;
 		}
 
 		/// <summary>
@@ -1193,8 +1187,7 @@ namespace C1.Win.C1Chart
 		}
 		internal double fromDecimal(decimal dc)
 		{
-			Double d = Decimal.ToDouble(dc);
-			return d;
+			return Decimal.ToDouble(dc);
 		}
 	
 		#endregion //Type conversion methods

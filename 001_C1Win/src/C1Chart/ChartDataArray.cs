@@ -210,17 +210,14 @@ namespace C1.Win.C1Chart
                 // pointdata is special case
                 if (this._isPointData)
                 {
-                    PointF o = m_parent.m_cpdata.getPoint(index).ToPointF();
-
-                    return o;
+                    return m_parent.m_cpdata.getPoint(index).ToPointF();
                 }
 
                 double d = 0;
                 m_parent.m_cpdata.getArrayElementValue(m_arrayIndex, index, ref d);
 
                 C1ChartDataConverter cvt = new C1ChartDataConverter(d);
-                object f = cvt.toObject(this._type);
-                return f;
+                return cvt.toObject(this._type);
             }
 
             set
@@ -319,9 +316,7 @@ namespace C1.Win.C1Chart
 			// if pointdata return the array
 			if (this._isPointData)
 			{
-                PointF[] pa = m_parent.m_cpdata.getPointFData();
-
-                return pa;
+                return m_parent.m_cpdata.getPointFData();
             }
 
             // A missing array returns null rather than an empty array of the external type.
@@ -354,9 +349,7 @@ namespace C1.Win.C1Chart
                     throw new System.ArgumentException("PointF or PointF array type required");
                 }
 
-                PointF[] pa = m_parent.m_cpdata.getPointFData();
-
-                return pa;
+                return m_parent.m_cpdata.getPointFData();
             }
 
             double[] da = m_parent.m_cpdata._getIndexedArray(m_arrayIndex);

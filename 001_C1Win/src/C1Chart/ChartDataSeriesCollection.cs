@@ -65,11 +65,8 @@ namespace C1.Win.C1Chart
 		{
 			// Slot 0 of the enum is left out of the cycle: with len 16 the seed gives values 1
 			// through 15, so seed 15 gives 1.
-			int offs = len;
 			// we exclude None = 0 from the cycle
-			int tmp = (seed % (offs - 1)) + 1;
-
-			return tmp;
+			return (seed % (len - 1)) + 1;
 		}
 
 		internal static Color getColorByIndex(int index)

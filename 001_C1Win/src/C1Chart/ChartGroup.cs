@@ -499,8 +499,7 @@ namespace C1.Win.C1Chart
         {
             if (m_plotCache == null)
                 return Rectangle.Empty;
-            Rectangle rect = m_plotCache.getRectFromDataIndex(SeriesIndex, PointIndex);
-            return rect;
+            return m_plotCache.getRectFromDataIndex(SeriesIndex, PointIndex);
         }
 
         [Browsable(false)]

@@ -48,8 +48,7 @@ namespace C1.Win.C1Chart
     internal ChartLabel createNewChartLabel(C1Chart chart, baseChartStyle parentStyle)
     {
       baseChartStyle newStyle = parentStyle.createNewStyleFromName(m_styleName);
-			ChartLabel cl = new ChartLabel(newStyle, chart);
-			return cl;
+			return new ChartLabel(newStyle, chart);
 		}
 		/// <summary>
 		/// Copies the label's settings. The style itself is not copied; it comes from

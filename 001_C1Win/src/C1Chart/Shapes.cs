@@ -223,8 +223,7 @@ namespace C1.Win.C1Chart
 			if (angler > Math.PI / 2 && angler <= 3 * Math.PI / 2)
 				p1 += Math.PI;
 			PointF center = new PointF(rf.X + cx, rf.Y + cy);
-			PointF pts = new PointF(center.X + cx * (float)Math.Cos(p1), center.Y + cy * (float)Math.Sin(p1));
-			return pts;
+			return new PointF(center.X + cx * (float)Math.Cos(p1), center.Y + cy * (float)Math.Sin(p1));
 		}
 	}
 	#endregion Must be accessible from ChartData.cs
