@@ -1778,13 +1778,13 @@ namespace C1.Win.C1Chart
             return val;
         }
         /// <summary>
-        /// 0.017453292519943295 is π/180. Input already in radians is returned unchanged.
+        /// baseChartUtils.toRadian is π/180. Input already in radians is returned unchanged.
         /// </summary>
         internal double _toRadians(double val)
         {
             if (m_degrees)
             {
-                val *= (0.017453292519943295);
+                val *= baseChartUtils.toRadian;
             }
             return val;
         }
@@ -1815,7 +1815,7 @@ namespace C1.Win.C1Chart
 
         internal double _radiansFromDegrees(double degrees)
         {
-            return degrees*(0.017453292519943295);
+            return degrees*baseChartUtils.toRadian;
         }
         internal double _degreesFromRadians(double radians)
         {
@@ -1889,7 +1889,7 @@ namespace C1.Win.C1Chart
                     if (m_degrees)
                     {
                         // The old unit is degrees, so the angle is multiplied by π/180.
-                        m_start = m_start * (0.017453292519943295);
+                        m_start = m_start * baseChartUtils.toRadian;
                     }
                     else
                     {

@@ -20,7 +20,7 @@ namespace C1.Win.C1Chart
 		private void initLabel()
 		{
 			// This region code is reported by hit testing for labels.
-			m_regionCode = 10;
+			m_regionCode = (int)ChartRegionEnum.ChartLabel;
 		}
 		//
 		private AttachMethodEnum m_attachMethod = AttachMethodEnum.Coordinate;
