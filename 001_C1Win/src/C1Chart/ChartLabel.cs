@@ -112,10 +112,10 @@ namespace C1.Win.C1Chart
       {
         // The group index selects the plot cache. An index outside the ChartGroups range yields
         // null, which AutoPosition treats as an anchor that can't be resolved.
-        int si = m_attachData.GroupIndex;
-        if(si >= 0 && si < _chart.ChartGroups.Count)
+        int gi = m_attachData.GroupIndex;
+        if(gi >= 0 && gi < _chart.ChartGroups.Count)
         {
-          return _chart.ChartGroups[si]._plotCache;
+          return _chart.ChartGroups[gi]._plotCache;
         }
         return null;
       }

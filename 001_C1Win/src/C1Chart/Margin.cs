@@ -112,8 +112,8 @@ namespace C1.Win.C1Chart
 			{
 				// A fresh Margin is handed to the base parser in place of obj. The incoming obj is
 				// not used for the result.
-				Margin maar = new Margin();
-				return base.ObjFromString(maar, str);
+				Margin margin = new Margin();
+				return base.ObjFromString(margin, str);
 			}
 
 		}
