@@ -1225,7 +1225,7 @@ namespace C1.Win.C1ChartBase
 		internal void replaceStyle(C1.Util.Styles.Style styleInNewContext) 
 		{
 			// The name is read before setStyle replaces m_style.
-			String styleName = (String)m_style.m_Name;
+			String styleName = m_style.m_Name;
 			setStyle(styleName, styleInNewContext);	
 		}
 
