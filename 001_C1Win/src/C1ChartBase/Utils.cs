@@ -108,10 +108,7 @@ namespace C1.Win.C1ChartBase
 		{
 			// The library event is wrapped so subscribers see this wrapper as the source rather
 			// than the underlying style.
-			baseChartStyleEventArgs b = 
-				new baseChartStyleEventArgs(this, e);
-
-			OnStyleChanged(b);
+			OnStyleChanged(new baseChartStyleEventArgs(this, e));
 		}
 		#endregion
 
@@ -1272,9 +1269,7 @@ namespace C1.Win.C1ChartBase
 				newStyle = sc.AddStyle( name, m_style );
 			}
 
-			baseChartStyle newBase = new baseChartStyle( newStyle, inherits );
-
-			return newBase;
+			return new baseChartStyle( newStyle, inherits );
 		}
 
 		/// <summary>
