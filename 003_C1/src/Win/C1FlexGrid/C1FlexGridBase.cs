@@ -2552,7 +2552,7 @@ namespace C1.Win.C1FlexGrid
 				rg.r1 = Rows.GetItemAt(yp);
 				// The last visible row is the one under the bottom edge of the scroll area. Past
 				// the end, it falls back to the last row.
-				rg.r2 = Rows.GetItemAt(yp + (int)rcClient.Height);
+				rg.r2 = Rows.GetItemAt(yp + rcClient.Height);
 				if (rg.r2 < 0)				rg.r2 = Rows.Count - 1;
 				// If the lookup lands in the fixed area, the view collapses to the first
 				// scrollable row.
@@ -2565,7 +2565,7 @@ namespace C1.Win.C1FlexGrid
 				int lf = Cols[c1].Left;
 				int xp = lf - ScrollPosition.X;
 				rg.c1 = Cols.GetItemAt(xp);
-				rg.c2 = Cols.GetItemAt(xp + (int)rcClient.Width);
+				rg.c2 = Cols.GetItemAt(xp + rcClient.Width);
 				if (rg.c2 < 0)				rg.c2 = Cols.Count - 1;
 				if (rg.c2 < c1)				rg.c1 = rg.c2 = c1;
 			}
@@ -2623,7 +2623,7 @@ namespace C1.Win.C1FlexGrid
 			if (Rows.Count == 0 || Cols.Count == 0)
 			{
 				CellStyle es = Styles[CellStyleEnum.EmptyArea];
-				e.Graphics.FillRectangle((Brush)es.BackColorBrush, this.ClientRectangle);
+				e.Graphics.FillRectangle(es.BackColorBrush, this.ClientRectangle);
 				return;
 			}
 
@@ -2685,18 +2685,18 @@ namespace C1.Win.C1FlexGrid
 				if (rc0.Right < rcClient.Right)
 				{
 					int dx = rcClient.Right - rc0.Right;
-					e.Graphics.FillRectangle((Brush)backBr, rc0.Right, 0, dx, rcClient.Height);
+					e.Graphics.FillRectangle(backBr, rc0.Right, 0, dx, rcClient.Height);
 					// A one-pixel border line is drawn along the grid's outer edge when the
 					// empty-area style has a border brush.
 					if (borderBr != null)
-						e.Graphics.FillRectangle((Brush)borderBr, rc0.Right, 0, 1, rc0.Bottom+1);
+						e.Graphics.FillRectangle(borderBr, rc0.Right, 0, 1, rc0.Bottom+1);
 				}
 				if (rc0.Bottom < rcClient.Bottom)
 				{
 					int dy = rcClient.Bottom - rc0.Bottom;
-					e.Graphics.FillRectangle((Brush)backBr, 0, rc0.Bottom, rcClient.Width, dy);
+					e.Graphics.FillRectangle(backBr, 0, rc0.Bottom, rcClient.Width, dy);
 					if (borderBr != null)
-						e.Graphics.FillRectangle((Brush)borderBr, 0, rc0.Bottom, rc0.Right, 1);
+						e.Graphics.FillRectangle(borderBr, 0, rc0.Bottom, rc0.Right, 1);
 				}
 			}
 		} // DrawGrid

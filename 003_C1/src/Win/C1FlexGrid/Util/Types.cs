@@ -174,7 +174,7 @@ namespace C1.Win.C1FlexGrid.Util
                         // the catch below then makes the result null.
                         return (decimal)val;
                     case TypeCode.Double:
-                        return (double)val;
+                        return val;
                     case TypeCode.Int16:
                         return (short)val;
                     case TypeCode.Int32:
