@@ -2400,8 +2400,7 @@ namespace C1.Win.C1FlexGrid
 		//----------------------------------------------------------------
 		internal virtual bool ExtendCol(int col)
 		{
-			bool extend = _extendLastCol && col == Cols.GetLastVisible();
-			return extend;
+			return _extendLastCol && col == Cols.GetLastVisible();
 		}
 		// rectangle for non-fixed cells
 		internal virtual System.Drawing.Rectangle ScrollRectangle
@@ -2895,8 +2894,7 @@ namespace C1.Win.C1FlexGrid
 			if (_drawMode == DrawModeEnum.OwnerDraw && OwnerDrawCell != null)
 			{
 				// notify the user
-				CellStyle _s = new CellStyle(s);
-				OwnerDrawCellEventArgs e = new OwnerDrawCellEventArgs(this, g, row, col, _s, rc, str, img);
+				OwnerDrawCellEventArgs e = new OwnerDrawCellEventArgs(this, g, row, col, new CellStyle(s), rc, str, img);
 				OwnerDrawCell(this, e);
 
 				// done if the user drew the cell
