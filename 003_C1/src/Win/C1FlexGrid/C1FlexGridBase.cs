@@ -2938,7 +2938,7 @@ namespace C1.Win.C1FlexGrid
                 {
 					// Index 0 is the up glyph and index 1 the down glyph, following the resource
 					// order set in the constructor.
-					Bitmap glyph = (order & SortFlags.Ascending) != 0 ? (Bitmap)_glyphs[0] : (Bitmap)_glyphs[1];
+					Bitmap glyph = (order & SortFlags.Ascending) != 0 ? (Bitmap)_glyphs[(int)GlyphEnum.SortUp] : (Bitmap)_glyphs[(int)GlyphEnum.SortDn];
 					// The space kept for the glyph is its width plus 6. A 10-pixel glyph takes 16
 					// pixels at the right of the header.
 					int w = glyph.Width + 6;
