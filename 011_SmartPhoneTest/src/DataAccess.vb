@@ -66,7 +66,8 @@ Public Class DataAccess
             dvfilter = New DataView()
             dvfilter.Table = ds.Tables(0)
             dvfilter.RowFilter = strCriteria
-            dvfilter.Sort = "OrderDate DESC"
+            ds.Tables(0).Columns.Add("OrderDateSort", GetType(DateTime), "Convert(OrderDate, 'System.DateTime')")
+            dvfilter.Sort = "OrderDateSort DESC"
             dvOrders = dvfilter
             Return dvOrders
         Catch ex As Exception
