@@ -31,12 +31,14 @@ Partial Public Class frmCustomerDetail
         Dim dlg As New frmOrders(m_strCustID)
         ' Both dialogs get the same customer ID this form was created with.
         dlg.ShowDialog()
+        dlg.Dispose()
     End Sub
 
     Private Sub menuNewOrder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuNewOrder.Click
         'New Orders
         Dim dlg As New frmProductList(m_strCustID)
         dlg.ShowDialog()
+        dlg.Dispose()
     End Sub
 
     Private Sub menuBack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuBack.Click
