@@ -48,8 +48,9 @@ Public Class frmCustomers
         If m_blFinishedLoading Then
 
             ' SelectedValue holds the CustomerID set as ValueMember.
-            Dim objfrmCustomerDetail As New frmCustomerDetail(CStr(ComboBox1.SelectedValue))
-            objfrmCustomerDetail.ShowDialog()
+            Using objfrmCustomerDetail As New frmCustomerDetail(CStr(ComboBox1.SelectedValue))
+                objfrmCustomerDetail.ShowDialog()
+            End Using
         End If
 
     End Sub
