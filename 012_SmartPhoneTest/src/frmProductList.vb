@@ -71,6 +71,7 @@ Public Class frmProductList
             'Create an instance of frmSaveOrders 
             frmOrders = New frmSaveOrders(m_strCustomerID, Me.cboProducts.Text, Integer.Parse(Me.cboCategory.SelectedValue), Me.cboProducts.SelectedValue, Me.lblPriceVal.Text)
             frmOrders.ShowDialog()
+            frmOrders.Dispose()
         End If
     End Sub
 
