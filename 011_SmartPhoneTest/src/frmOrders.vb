@@ -55,6 +55,7 @@ Public Class frmOrders
         ' The new order is for this form's customer.
         Dim objProductList As New frmProductList(m_strCustID)
         objProductList.ShowDialog()
+        objProductList.Dispose()
 
     End Sub
 

@@ -81,6 +81,7 @@ Public Class frmProductList
             ' This is modal, so this form waits until the order form closes.
             Dim frmOrder As New frmSaveOrders(m_strCustomerID, cboxProducts.Text, (Int32.Parse((CStr(cboxCategory.SelectedValue)))), CInt(cboxProducts.SelectedValue), lblPriceVal.Text)
             frmOrder.ShowDialog()
+            frmOrder.Dispose()
         End If
     End Sub
 

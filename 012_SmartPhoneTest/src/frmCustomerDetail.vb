@@ -40,6 +40,7 @@ Partial Public Class frmCustomerDetail
         ' This opens modally, so this form waits until the orders form closes.
         frm = New frmOrders(m_strCustID)
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     Private Sub menuNewOrder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuNewOrder.Click
@@ -47,6 +48,7 @@ Partial Public Class frmCustomerDetail
 
         frm = New frmProductList(m_strCustID)
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     Private Sub menuBack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuBack.Click

@@ -60,6 +60,7 @@ Partial Public Class frmCustomers
             Dim s As String = (CType(cboCustomers.SelectedValue, String))
             frm = New frmCustomerDetail(s)
             frm.ShowDialog()
+            frm.Dispose()
         End If
     End Sub
 

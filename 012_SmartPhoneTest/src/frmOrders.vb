@@ -39,6 +39,7 @@ Public Class frmOrders
 
         Dim frm As New frmProductList(m_strCustID)
         frm.ShowDialog()
+        frm.Dispose()
 
         ' ShowDialog blocks, so this reload runs after the new order is placed.
         Check_For_Orders()

@@ -47,6 +47,7 @@ Public Class SmartPhoneTests
         frm.cboCustomers.SelectedIndex = 3
         Assert.Equal("O'Reilly Foods|Sean O'Reilly|12 Quay St.", shown)
         Assert.False(d.Visible)
+        Assert.True(d.IsDisposed)
     End Sub
 
     <Fact>
@@ -80,7 +81,7 @@ Public Class SmartPhoneTests
     Sub NewOrder_PickCategoryAndProduct_SaveShowsInOrders()
         Dim o As New frmOrders("AROUT")
         o.Show()
-        Dim products As String() = Nothing, price = "", name = "", total = "", after = ""
+        Dim products As String() = Nothing, price = "", name = "", total = "", after = "", save As Form = Nothing
         Ui.OnNext(Sub(f)
                       Dim p = CType(f, frmProductList)
                       p.cboCategory.SelectedIndex = 2
@@ -89,6 +90,7 @@ Public Class SmartPhoneTests
                       price = p.lblPriceVal.Text
                       Ui.OnNext(Sub(g)
                                     Dim s = CType(g, frmSaveOrders)
+                                    save = s
                                     name = s.lblProductNameVal.Text & " " & s.lblPriceVal.Text
                                     s.txtQuantity.Text = "2"
                                     total = s.lblTotalVal.Text
@@ -106,6 +108,7 @@ Public Class SmartPhoneTests
         Assert.Equal("Teatime Chocolate Biscuits 9.2", name)
         Assert.Equal("$18.4", total)
         Assert.Equal("1", after)
+        Assert.True(save.IsDisposed)
         Assert.Equal("Customer Orders:", o.lblCustomer.Text)
         Assert.Equal({"Teatime Chocolate Biscuits"}, Ui.Names(o.cboItem))
         Assert.Equal("2", New DataAccess().CustomerOrders("AROUT")(0)("Quantity"))
