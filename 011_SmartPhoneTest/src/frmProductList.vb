@@ -79,7 +79,7 @@ Public Class frmProductList
     Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
         If m_blProductsLoaded Then
             ' This is modal, so this form waits until the order form closes.
-            Dim frmOrder As New frmSaveOrders(m_strCustomerID, cboxProducts.Text, (Int32.Parse((CStr(cboxCategory.SelectedValue)))), CInt(cboxProducts.SelectedValue), lblPriceVal.Text)
+            Dim frmOrder As New frmSaveOrders(m_strCustomerID, cboxProducts.Text, Int32.Parse(CStr(cboxCategory.SelectedValue)), CInt(cboxProducts.SelectedValue), lblPriceVal.Text)
             frmOrder.ShowDialog()
             frmOrder.Dispose()
         End If
