@@ -57,8 +57,7 @@ Partial Public Class frmCustomers
 
         If m_blFinishedLoading Then
             ' SelectedValue is the CustomerID because of ValueMember.
-            Dim s As String = (CType(cboCustomers.SelectedValue, String))
-            frm = New frmCustomerDetail(s)
+            frm = New frmCustomerDetail(CType(cboCustomers.SelectedValue, String))
             frm.ShowDialog()
             frm.Dispose()
         End If
