@@ -57,7 +57,7 @@ Partial Public Class frmCustomers
 
         If m_blFinishedLoading Then
             ' SelectedValue is the CustomerID because of ValueMember.
-            frm = New frmCustomerDetail(CType(cboCustomers.SelectedValue, String))
+            frm = New frmCustomerDetail(CType(strCustID, String))
             frm.ShowDialog()
             frm.Dispose()
         End If
