@@ -40,7 +40,7 @@ public class ConverterTests
 		Assert.Equal(back.GetValue(2), s.Y[2]);
 	}
 
-	/// <summary>The default hole (the largest float) survives float data; whole-number types saturate at their limits.</summary>
+	/// <summary>The default hole (the largest float) survives float data, and a series without a data parent has none; whole-number types saturate at their limits.</summary>
 	[Fact]
 	public void DefaultHoleAndOutOfRangeValues()
 	{
@@ -49,6 +49,7 @@ public class ConverterTests
 		s.Y.CopyDataIn(new float[] { 2f, float.MaxValue });
 		Assert.True(s.IsHole(((double[])s.Y.CopyDataOut(typeof(double)))[1]));
 		Assert.Equal(float.MaxValue, ((float[])s.Y.CopyDataOut())[1]);
+		Assert.False(new ChartDataSeries().IsHole(float.MaxValue));
 
 		C1ChartDataConverter big = new C1ChartDataConverter(new double[] { 1e20, -1e20, double.NaN });
 		Assert.Equal(new int[] { int.MaxValue, int.MinValue, 0 }, big.Int32ValArray);

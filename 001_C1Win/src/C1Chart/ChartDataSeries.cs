@@ -448,9 +448,8 @@ namespace C1.Win.C1Chart
 		[Description("Returns true if the passed value is a data hole")]
 		public bool IsHole(double x)
 		{
-			// NaN and infinities always count as holes besides the parent's hole value. This
-			// throws when the series has no data parent.
-			return (Double.IsNaN(x) || Double.IsInfinity(x) || x == m_dataParent.Hole);
+			// NaN and infinities always count as holes besides the parent's hole value.
+			return (Double.IsNaN(x) || Double.IsInfinity(x) || x == _hole);
 		}
 
 		internal double _maxVal(double[] xa)
