@@ -212,6 +212,8 @@ public class EditorTests
 			ButtonOf(f, "OK").PerformClick();
 		});
 		Assert.Equal(2, c.ChartArea.AxisX.ValueLabels.Count);
+		c.ChartArea.AxisX.ValueLabels[1].Text = "Feb";
+		Assert.Same(c.ChartArea.AxisX.ValueLabels[1], c.ChartArea.AxisX.ValueLabels["Feb"]);
 	}
 
 	/// <summary>The groups can be neither added nor removed; Down moves the shown group later in drawing order.</summary>

@@ -460,8 +460,7 @@ namespace C1.Win.C1Chart
 				for (;i<cnt;i++)
 				{
 					ValueLabel l = (ValueLabel)List[i];
-					// A label whose Text is null throws here instead of being skipped.
-					if (l.Text.Equals(text))
+					if (l.Text != null && l.Text.Equals(text))
 					{
 						return l;
 					}
