@@ -101,10 +101,12 @@ Partial Public Class ProductForm
                 UpdateButton.Enabled = True
                 Cursor.Current = Cursors.Default
             Else
+                ceReader.Close()
                 Cursor.Current = Cursors.Default
                 MessageBox.Show("No products found", "No Products", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             End If
         Catch ex As SqlCeException
+            ceConn.Close()
             Cursor.Current = Cursors.Default
             For Each er As SqlCeError In ex.Errors
                 MessageBox.Show(er.Message, "Error fetching data", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)

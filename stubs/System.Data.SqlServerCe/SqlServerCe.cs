@@ -91,6 +91,7 @@ namespace System.Data.SqlServerCe
         internal SqliteConnection Conn;
         public SqlCeConnection(string connectionString) { source = Device.Source(connectionString); }
         public void Open() { Conn = Device.Open(source); }
+        public void Close() { if (Conn != null) Conn.Close(); }
     }
 
     public sealed class SqlCeParameter

@@ -70,6 +70,12 @@ Public Class ProductFormTests
         End Using
     End Function
 
+    ' Counts this process's open files on the device's replica.
+    Private Function ReplicaHandles() As Integer
+        Dim replica As String = Path.Combine(dir, "device", "My Documents", "products.sdf")
+        Return Directory.GetFiles("/proc/self/fd").Count(Function(fd) New Mono.Unix.UnixSymbolicLinkInfo(fd).ContentsPath = replica)
+    End Function
+
     <Fact>
     Public Sub MainCreatesReplicaOfPublication()
         Dim seen As String = Nothing
@@ -168,6 +174,16 @@ Public Class ProductFormTests
     End Sub
 
     <Fact>
+    Public Sub FetchOfEmptyReplicaLeavesNoConnectionOpen()
+        Publisher("DELETE FROM Products")
+        Dim f As ProductForm = Shown()
+        Click(f.CreateButton)
+        Assert.Equal("No Products: No products found", Click(f.FetchButton))
+        Assert.True(f.FetchButton.Enabled)
+        Assert.Equal(0, ReplicaHandles())
+    End Sub
+
+    <Fact>
     Public Sub FetchWithoutDatabaseShowsSqlCeError()
         Dim f As ProductForm = Shown()
         Dim shownBoxes As String = Click(f.FetchButton)
@@ -180,5 +196,7 @@ Public Class ProductFormTests
         Environment.SetEnvironmentVariable("SQLCE_PUBLISHER", Path.Combine(dir, "nowhere"))
         Dim f As ProductForm = Shown()
         Assert.StartsWith("Error subscribing to database: The publisher database Northwind cannot be found.", Click(f.CreateButton))
+        Assert.StartsWith("Error fetching data: ", Click(f.FetchButton))
+        Assert.Equal(0, ReplicaHandles())
     End Sub
 End Class
