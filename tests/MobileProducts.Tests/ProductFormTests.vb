@@ -12,6 +12,7 @@ Public Class ProductFormTests
 
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "mobileproducts-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly pubFile As String = Path.Combine(dir, "publisher", "Northwind.db")
+    Private ReadOnly replicaFile As String = Path.Combine(dir, "device", "My Documents", "products.sdf")
     Private ReadOnly boxes As New List(Of String)
     Private WithEvents Closer As New Timer With {.Interval = 20}
     Private form As ProductForm
@@ -72,8 +73,7 @@ Public Class ProductFormTests
 
     ' Counts this process's open files on the device's replica.
     Private Function ReplicaHandles() As Integer
-        Dim replica As String = Path.Combine(dir, "device", "My Documents", "products.sdf")
-        Return Directory.GetFiles("/proc/self/fd").Count(Function(fd) New Mono.Unix.UnixSymbolicLinkInfo(fd).ContentsPath = replica)
+        Return Directory.GetFiles("/proc/self/fd").Count(Function(fd) New Mono.Unix.UnixSymbolicLinkInfo(fd).ContentsPath = replicaFile)
     End Function
 
     <Fact>
@@ -90,7 +90,7 @@ Public Class ProductFormTests
         driver.Start()
         ProductForm.Main()
         Assert.Equal("Replicated: Replica database created", seen)
-        Using conn As New SqliteConnection("Data Source=" & Path.Combine(dir, "device", "My Documents", "products.sdf")),
+        Using conn As New SqliteConnection("Data Source=" & replicaFile),
               cmd As New SqliteCommand("SELECT COUNT(*) FROM Products", conn)
             conn.Open()
             Assert.Equal(77L, cmd.ExecuteScalar())
